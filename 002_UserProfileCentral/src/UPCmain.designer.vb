@@ -1,0 +1,54 @@
+Partial Class UPCmain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TimerStartup As Timer
+    Friend WithEvents GroupBoxRemoteCon As GroupBox
+    Friend WithEvents RadioRemoteCred3 As RadioButton
+    Friend WithEvents RadioRemoteCred2 As RadioButton
+    Friend WithEvents RadioRemoteCred1 As RadioButton
+    Friend WithEvents ToolTip1 As ToolTip
+    Friend WithEvents TextBoxPassword As TextBox
+    Friend WithEvents TextBoxUsername As TextBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents Label1 As Label
+    Friend WithEvents GroupBoxFileLocations As GroupBox
+    Friend WithEvents LabelUPCStoreFolder As Label
+    Friend WithEvents LabelUPCToolsFolder As Label
+    Friend WithEvents TextBoxUPCStoreFolder As TextBox
+    Friend WithEvents TextboxUPCToolsFolder As TextBox
+    Friend WithEvents TimerWaitForGetUsers As Timer
+    Friend WithEvents ButtonToolsPathChange As Button
+    Friend WithEvents FolderBrowserDialog1 As FolderBrowserDialog
+    Friend WithEvents GroupBoxSelectPC As GroupBox
+    Friend WithEvents RadioButtonRestore As RadioButton
+    Friend WithEvents RadioButtonBackup As RadioButton
+    Friend WithEvents LabelRemoteAdminINFO As Label
+    Friend WithEvents LabelFileLocationINFO As Label
+    Friend WithEvents TimerStartup2 As Timer
+    Friend WithEvents GroupBoxRestoredLocalUsers As GroupBox
+    Friend WithEvents CheckBoxEnableUserAccount As CheckBox
+    Friend WithEvents CheckBoxCreateUserAccount As CheckBox
+    Friend WithEvents GroupBoxBackupPC As GroupBox
+    Friend WithEvents GroupBoxPCtoRestoreTo As GroupBox
+    Friend WithEvents ButtonStartRestore As Button
+    Friend WithEvents ComboBoxPcToRestoreTo As ComboBox
+    Friend WithEvents GroupboxMD As GroupBox
+    Friend WithEvents TextBoxMD As TextBox
+    Friend WithEvents CheckBoxMD As CheckBox
+    Friend WithEvents GroupboxCU As GroupBox
+    Friend WithEvents TextBoxCU As TextBox
+    Friend WithEvents CheckBoxCU As CheckBox
+    Friend WithEvents ComboBoxBackupSet As ComboBox
+    Friend WithEvents ButtonStartBackup As Button
+    Friend WithEvents ButtonListUsers As Button
+    Friend WithEvents ComboBoxPCs As ComboBox
+    Friend WithEvents GroupboxEncryptedFiles As GroupBox
+    Friend WithEvents ComboBoxEncryptedfiles As ComboBox
+    Friend WithEvents GroupBoxUsers As GroupBox
+    Friend WithEvents CheckedListBoxUsers As CheckedListBox
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents ToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents EditRemoteCredentialsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents EditFileLocationSettingsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents EditAdvancedUSMTSettingsToolStripMenuItem As ToolStripMenuItem
+End Class
