@@ -111,7 +111,7 @@ Partial Public Class UPCmain
 
         CheckedListBoxXML.Items.Clear()
         CheckedListBoxXMLdefault.Items.Clear()
-        For Each xml In USMTEnvironment.GetFiles("*.xml")
+        For Each xml As FileInfo In USMTEnvironment.GetFiles("*.xml")
             CheckedListBoxXML.Items.Add(xml.Name)      'Use in USMT window
             CheckedListBoxXMLdefault.Items.Add(xml.Name) 'Use in configuration xml window
 

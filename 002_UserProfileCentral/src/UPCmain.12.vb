@@ -449,7 +449,7 @@ Partial Public Class UPCmain
                 Dim dirs = New IO.DirectoryInfo(pathToLogFile & "\" & Computername & "_Ext").GetDirectories()
                 Dim dirs2 = From EachFolder In dirs Order By EachFolder.CreationTime
 
-                For Each dir In dirs2
+                For Each dir As IO.DirectoryInfo In dirs2
 
                     If dir.Name.Contains("_") Then
 

@@ -1,0 +1,36 @@
+#!/bin/bash
+# Installs what is missing, builds everything that builds and runs all tests (needs a display:
+# run it under xvfb-run, as .ci/run does).
+set -e
+PACKAGES="mono-devel libmono-system-windows-forms4.0-cil libmono-system-ldap4.0-cil libmono-system-security4.0-cil xvfb xdg-utils gcc"
+if ! dpkg -s $PACKAGES >/dev/null 2>&1; then
+    apt-get update -q
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -q $PACKAGES
+fi
+source "$(dirname "$0")/env.sh"
+cd "$ROOT"
+for project in tests/*/*.Tests.vbproj; do
+    dotnet build -nologo -v q "$project"
+done
+
+XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+passed=0; failed=0
+# Runs one test assembly with the Windows host stand-in and adds up its results.
+run_tests() {
+    local output
+    output="$("$@" 2>&1)" || true
+    echo "$output"
+    local summary
+    summary="$(echo "$output" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)"
+    if [ -z "$summary" ]; then failed=$((failed + 1)); return; fi
+    local total errors fails skipped
+    read -r total errors fails skipped <<<"$(echo "$summary" | sed -E 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/')"
+    passed=$((passed + total - errors - fails - skipped))
+    failed=$((failed + errors + fails))
+}
+TEST_HOME="$(mktemp -d)"
+run_tests env HOME="$TEST_HOME" LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: \
+    mono "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none
+rm -rf "$TEST_HOME"
+echo "$passed passed, $failed failed"
+[ "$failed" -eq 0 ]
