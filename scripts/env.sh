@@ -5,8 +5,11 @@ mkdir -p "$BUILD"
 if [ ! -f "$BUILD/winhost.so" ] || [ "$ROOT/stubs/windows/winhost.c" -nt "$BUILD/winhost.so" ]; then
     gcc -shared -fPIC -O2 -o "$BUILD/winhost.so" "$ROOT/stubs/windows/winhost.c" -ldl
 fi
-# Runs mono with the Windows host stand-in.
-winmono() {
-    LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: \
-        LOCALAPPDATA="${LOCALAPPDATA_DIR:-$PWD/LocalAppData}" APPDATA="${APPDATA_DIR:-$PWD/AppData}" mono "$@"
+# mono with the Windows host stand-in: "${WINMONO[@]}" program.exe
+WINMONO=(env LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: mono)
+# The working folder of the start commands, with LOCALAPPDATA and APPDATA in it.
+start_in_run() {
+    mkdir -p "$ROOT/run/LocalAppData" "$ROOT/run/AppData"
+    cd "$ROOT/run"
+    export LOCALAPPDATA="$ROOT/run/LocalAppData" APPDATA="$ROOT/run/AppData"
 }

@@ -3,6 +3,5 @@
 set -e
 source "$(dirname "$0")/env.sh"
 dotnet build -v q -nologo "$ROOT/001_USMTafterburner/src/USMTafterburner.vbproj" >/dev/null
-mkdir -p "$ROOT/run/LocalAppData" "$ROOT/run/AppData"
-cd "$ROOT/run"
-winmono "$ROOT/001_USMTafterburner/src/bin/Debug/net48/USMTafterburner.exe"
+start_in_run
+"${WINMONO[@]}" "$ROOT/001_USMTafterburner/src/bin/Debug/net48/USMTafterburner.exe"

@@ -29,8 +29,10 @@ run_tests() {
     failed=$((failed + errors + fails))
 }
 TEST_HOME="$(mktemp -d)"
-run_tests env HOME="$TEST_HOME" LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: \
-    mono "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none
+export HOME="$TEST_HOME"
+run_tests "${WINMONO[@]}" "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none
+run_tests scripts/domain.sh "${WINMONO[@]}" "$XUNIT" \
+    tests/UserProfileCentral.Tests/bin/Debug/net48/UserProfileCentral.Tests.dll -parallel none
 rm -rf "$TEST_HOME"
 echo "$passed passed, $failed failed"
 [ "$failed" -eq 0 ]
