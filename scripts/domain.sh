@@ -20,6 +20,9 @@ fi
 DATA="${AD_DATA:-$(dirname "$AD_EXE")}"
 DATA="$(cd "$DATA" && pwd)"
 
+# One domain workstation at a time: a second call waits for the first.
+exec 9>/tmp/upc-domain.lock
+flock 9
 port_answers() { (exec 3<>/dev/tcp/127.0.0.1/389) 2>/dev/null; }
 if port_answers; then
     echo "$0: port 389 is already in use" >&2

@@ -7,9 +7,10 @@ if [ ! -f "$BUILD/winhost.so" ] || [ "$ROOT/stubs/windows/winhost.c" -nt "$BUILD
 fi
 # mono with the Windows host stand-in: "${WINMONO[@]}" program.exe
 WINMONO=(env LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: mono)
-# The working folder of the start commands, with LOCALAPPDATA and APPDATA in it.
+# The working folder of the start commands (run/, or $RUN), with LOCALAPPDATA and APPDATA in it.
+RUN="${RUN:-$ROOT/run}"
 start_in_run() {
-    mkdir -p "$ROOT/run/LocalAppData" "$ROOT/run/AppData"
-    cd "$ROOT/run"
-    export LOCALAPPDATA="$ROOT/run/LocalAppData" APPDATA="$ROOT/run/AppData"
+    mkdir -p "$RUN/LocalAppData" "$RUN/AppData"
+    cd "$RUN"
+    export LOCALAPPDATA="$RUN/LocalAppData" APPDATA="$RUN/AppData"
 }

@@ -5,6 +5,6 @@ set -e
 source "$(dirname "$0")/env.sh"
 dotnet build -v q -nologo "$ROOT/002_UserProfileCentral/src/UserProfileCentral.vbproj" >/dev/null
 start_in_run
-export HOME="$ROOT/run/home"
+export HOME="$RUN/home"
 mkdir -p "$HOME"
 "$ROOT/scripts/domain.sh" "${WINMONO[@]}" "$ROOT/002_UserProfileCentral/src/bin/Debug/net48/UserProfileCentral.exe"

@@ -1,6 +1,6 @@
 #!/bin/bash
 # Installs what is missing, builds everything that builds and runs all tests (needs a display:
-# run it under xvfb-run, as .ci/run does).
+# run it under xvfb-run, as .ci/run does). Arguments go to the xunit runner, e.g. -class NAME.
 set -e
 PACKAGES="mono-devel libmono-system-windows-forms4.0-cil libmono-system-ldap4.0-cil libmono-system-security4.0-cil xvfb xdg-utils gcc"
 if ! dpkg -s $PACKAGES >/dev/null 2>&1; then
@@ -30,9 +30,9 @@ run_tests() {
 }
 TEST_HOME="$(mktemp -d)"
 export HOME="$TEST_HOME"
-run_tests "${WINMONO[@]}" "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none
+run_tests "${WINMONO[@]}" "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none "$@"
 run_tests scripts/domain.sh "${WINMONO[@]}" "$XUNIT" \
-    tests/UserProfileCentral.Tests/bin/Debug/net48/UserProfileCentral.Tests.dll -parallel none
+    tests/UserProfileCentral.Tests/bin/Debug/net48/UserProfileCentral.Tests.dll -parallel none "$@"
 rm -rf "$TEST_HOME"
 echo "$passed passed, $failed failed"
 [ "$failed" -eq 0 ]

@@ -5,7 +5,8 @@
  *  - the path arguments of the libc file calls that Mono uses have each '\' turned into '/',
  *    and a path that doesn't exist as written is looked up component by component without
  *    regard to case, as on Windows. So C:\x is the folder c:/x under the working folder and
- *    \\NAME\share\x is the folder /NAME/share/x.
+ *    \\NAME\share\x is the folder /NAME/share/x. Mono's process start drops the drive letter
+ *    (C:\x arrives as /x), so a missing absolute path that stands under c:/ is taken from there.
  */
 #define _GNU_SOURCE
 #include <dirent.h>
@@ -36,8 +37,22 @@ static int exists(const char *path)
     return real_lstat(path, &st) == 0;
 }
 
+static const char *lookup(const char *path, char *out);
+
 /* Writes the Linux form of path into out; returns out, or path itself when nothing changes. */
 static const char *fix(const char *path, char *out)
+{
+    const char *result = lookup(path, out);
+    if (result && result[0] == '/' && result[1] != '/' && !exists(result) && strlen(result) < PATH_MAX - 3) {
+        char drive[PATH_MAX], found[PATH_MAX];
+        snprintf(drive, sizeof drive, "c:%s", result);
+        const char *onc = lookup(drive, found);
+        if (exists(onc)) { strcpy(out, onc); return out; }
+    }
+    return result;
+}
+
+static const char *lookup(const char *path, char *out)
 {
     if (!path || (!strchr(path, '\\') && exists(path))) return path;
     size_t len = strlen(path);
