@@ -13,4 +13,6 @@ start_in_run() {
     mkdir -p "$RUN/LocalAppData" "$RUN/AppData"
     cd "$RUN"
     export LOCALAPPDATA="$RUN/LocalAppData" APPDATA="$RUN/AppData"
+    # A document that the program opens is shown by xdg-open, or else in a plain X text window.
+    export BROWSER="${BROWSER:-xmessage -file}"
 }

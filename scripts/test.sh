@@ -2,7 +2,7 @@
 # Installs what is missing, builds everything that builds and runs all tests (needs a display:
 # run it under xvfb-run, as .ci/run does). Arguments go to the xunit runner, e.g. -class NAME.
 set -e
-PACKAGES="mono-devel libmono-system-windows-forms4.0-cil libmono-system-ldap4.0-cil libmono-system-security4.0-cil xvfb xdg-utils gcc"
+PACKAGES="mono-devel libmono-system-windows-forms4.0-cil libmono-system-ldap4.0-cil libmono-system-security4.0-cil xvfb xdg-utils x11-utils gcc"
 if ! dpkg -s $PACKAGES >/dev/null 2>&1; then
     apt-get update -q
     DEBIAN_FRONTEND=noninteractive apt-get install -y -q $PACKAGES
@@ -30,6 +30,14 @@ run_tests() {
 }
 TEST_HOME="$(mktemp -d)"
 export HOME="$TEST_HOME"
+# The AD stand-in's data, a copy that tests may change (accounts.txt, computers.txt).
+export AD_DATA="$TEST_HOME/ad"
+mkdir -p "$AD_DATA"
+cp stubs/ad/accounts.txt stubs/ad/computers.txt "$AD_DATA"
+# Documents that the programs open are recorded in $OPENED_LOG instead.
+export WINHOST_OPEN="$ROOT/tests/record-open.sh" OPENED_LOG="$TEST_HOME/opened.log"
+# The PCs that tests make under /NAME/c$, beside the domain's computers.
+export EXTRA_HOSTS="PC5A PC5B PC5R1 PC5R2 NOPC5R srv5 srv5r srv6"
 run_tests "${WINMONO[@]}" "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none "$@"
 run_tests scripts/domain.sh "${WINMONO[@]}" "$XUNIT" \
     tests/UserProfileCentral.Tests/bin/Debug/net48/UserProfileCentral.Tests.dll -parallel none "$@"

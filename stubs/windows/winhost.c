@@ -6,7 +6,8 @@
  *    and a path that doesn't exist as written is looked up component by component without
  *    regard to case, as on Windows. So C:\x is the folder c:/x under the working folder and
  *    \\NAME\share\x is the folder /NAME/share/x. Mono's process start drops the drive letter
- *    (C:\x arrives as /x), so a missing absolute path that stands under c:/ is taken from there.
+ *    (C:\x arrives as /x), so a missing absolute path that stands under c:/ is taken from there;
+ *  - Process.Start of a document goes to $WINHOST_OPEN, else xdg-open (see the end of the file).
  */
 #define _GNU_SOURCE
 #include <dirent.h>
@@ -116,7 +117,7 @@ WRAP1(int, stat, struct stat *)
 WRAP1(int, lstat, struct stat *)
 WRAP1(int, stat64, struct stat64 *)
 WRAP1(int, lstat64, struct stat64 *)
-WRAP1(int, access, int)
+/* access: see below */
 WRAP1(int, mkdir, mode_t)
 WRAP1(int, chmod, mode_t)
 WRAP1(char *, realpath, char *)
@@ -162,4 +163,65 @@ int open64(const char *a, int flags, ...)
     REAL(open64); char o[PATH_MAX];
     va_list ap; va_start(ap, flags); mode_t mode = va_arg(ap, mode_t); va_end(ap);
     return real_open64(fix(a, o), flags, mode);
+}
+
+/*
+ * Process.Start(document): Mono 6.8's shell-execute never reaches its xdg-open fallback
+ * (ves_icall_..._ShellExecuteEx_internal tests the stale ret == FALSE after looking the
+ * handler up and gives up), so it only succeeds when the document itself passes as an
+ * executable. In mono only, a readable regular file without exec permission is reported
+ * executable to access(X_OK), and execve() of such a file runs the opener instead:
+ * $WINHOST_OPEN if set, else xdg-open, with the absolute path and without LD_PRELOAD.
+ */
+#include <errno.h>
+extern char *program_invocation_short_name;
+
+static int in_mono(void)
+{
+    return strncmp(program_invocation_short_name, "mono", 4) == 0;
+}
+
+/* a readable regular file that the real access() says is not executable */
+static int is_document(const char *path)
+{
+    static int (*real_access)(const char *, int);
+    if (!real_access) real_access = (int (*)(const char *, int))dlsym(RTLD_NEXT, "access");
+    struct stat st;
+    static int (*real_stat)(const char *, struct stat *);
+    if (!real_stat) real_stat = (int (*)(const char *, struct stat *))dlsym(RTLD_NEXT, "stat");
+    return real_stat(path, &st) == 0 && S_ISREG(st.st_mode)
+        && real_access(path, X_OK) != 0 && real_access(path, R_OK) == 0;
+}
+
+int access(const char *a, int mode)
+{
+    REAL(access); char o[PATH_MAX];
+    const char *p = fix(a, o);
+    int r = real_access(p, mode), err = errno;
+    if (r != 0 && (mode & X_OK) && err == EACCES && in_mono() && is_document(p)) return 0;
+    errno = err;
+    return r;
+}
+
+int execve(const char *a, char *const argv[], char *const envp[])
+{
+    REAL(execve); char o[PATH_MAX], abs[PATH_MAX];
+    const char *p = fix(a, o);
+    if (in_mono() && is_document(p)) {
+        static __typeof__(realpath) *real_rp;
+        if (!real_rp) real_rp = (__typeof__(realpath) *)dlsym(RTLD_NEXT, "realpath");
+        if (!real_rp(p, abs)) { strncpy(abs, p, PATH_MAX - 1); abs[PATH_MAX - 1] = '\0'; }
+        const char *opener = getenv("WINHOST_OPEN");
+        if (!opener || !*opener) opener = "xdg-open";
+        size_t n = 0;
+        while (envp[n]) n++;
+        char **env = malloc((n + 1) * sizeof *env), **e = env;
+        if (!env) return -1;
+        for (size_t i = 0; i < n; i++)
+            if (strncmp(envp[i], "LD_PRELOAD=", 11) != 0) *e++ = envp[i];
+        *e = NULL;
+        char *args[] = { (char *)opener, abs, NULL };
+        return execvpe(opener, args, env);
+    }
+    return real_execve(p, argv, envp);
 }
