@@ -18,7 +18,7 @@ passed=0; failed=0
 # Runs one test assembly with the Windows host stand-in and adds up its results.
 run_tests() {
     local output
-    output="$("$@" 2>&1)" || true
+    output="$(timeout 900 "$@" 2>&1)" || true
     echo "$output"
     local summary
     summary="$(echo "$output" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)"

@@ -234,7 +234,7 @@ Partial Public Class UPCmain
         End If
 
         If CheckBoxEncrypt.Checked = True Then
-            If TextBoxPassword.Text = "" Then
+            If TextBoxEncryptPassword.Text = "" Then
                 CheckBoxEncrypt.Checked = False
                 addandEncrypt = ""
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", "0")

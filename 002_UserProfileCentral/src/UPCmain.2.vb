@@ -196,6 +196,7 @@ Partial Public Class UPCmain
         CheckOfflineMigrationStatus()
 
         TimerMonitorRunning.Start()
+        CheckDarkMode()
         Me.Height = 705
         Me.Text = "User Profile Central Management Center " & UPCver
 
@@ -237,15 +238,17 @@ Partial Public Class UPCmain
             ' A missing stored version also differs, so it triggers the update. Cancel leaves
             ' UPCver unchanged, so the prompt returns on the next start.
             If Not UPCver1 = UPCver Then
-                Select Case MsgBox("UPC needs to update the UPCtools folder: '" & TextboxUPCToolsFolder.Text & "\'" & vbCrLf & vbCrLf & "After updating, copy over your custom xml's if any." & vbCrLf & "from the backup '" & TextboxUPCToolsFolder.Text.TrimEnd(Nothing) & "_" & UPCver1 & "'", MsgBoxStyle.OkCancel, "UPCtools Update")
+                ' The name that RenameDirectory below gives the old folder, beside it.
+                Dim ToolsBackup As String = Strings.Left(TextboxUPCToolsFolder.Text.TrimEnd(Nothing), InStrRev(TextboxUPCToolsFolder.Text.TrimEnd(Nothing), "\")) & "UPCtoolsBackup_" & UPCver1
+                Select Case MsgBox("UPC needs to update the UPCtools folder: '" & TextboxUPCToolsFolder.Text & "\'" & vbCrLf & vbCrLf & "After updating, copy over your custom xml's if any." & vbCrLf & "from the backup '" & ToolsBackup & "'", MsgBoxStyle.OkCancel, "UPCtools Update")
                     Case MsgBoxResult.Cancel
 
                     Case MsgBoxResult.Ok
 
                         Try
                             If My.Computer.FileSystem.DirectoryExists(TextboxUPCToolsFolder.Text.TrimEnd(Nothing)) Then
-                                If My.Computer.FileSystem.DirectoryExists(TextboxUPCToolsFolder.Text.TrimEnd(Nothing) & "_" & UPCver1) Then
-                                    My.Computer.FileSystem.DeleteDirectory(TextboxUPCToolsFolder.Text.TrimEnd(Nothing) & "_" & UPCver1, FileIO.DeleteDirectoryOption.DeleteAllContents)
+                                If My.Computer.FileSystem.DirectoryExists(ToolsBackup) Then
+                                    My.Computer.FileSystem.DeleteDirectory(ToolsBackup, FileIO.DeleteDirectoryOption.DeleteAllContents)
                                 End If
                                 ' RenameDirectory takes a bare new name, so the backup stays in
                                 ' the same parent folder.

@@ -541,7 +541,7 @@ Partial Public Class UPCmain
     ''' Copies the selection to the text box and the registry. In restore mode it also reloads the
     ''' restore view.
     ''' </summary>
-    Private Sub ComboBoxUPCStoreFolder_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub ComboBoxUPCStoreFolder_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxUPCStoreFolder.SelectedIndexChanged
         TextBoxUPCStoreFolder.Text = Me.ComboBoxUPCStoreFolder.SelectedItem
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "UPCStoreFolder", TextBoxUPCStoreFolder.Text)
         If RadioButtonRestore.Checked Then

@@ -10,7 +10,7 @@ Partial Public Class UPCmain
     ''' Rebuilds the store list without the selected entry, saves it to the registry, then reloads
     ''' the combo box from what was saved.
     ''' </summary>
-    Private Sub ButtonRemoveStoragelocation_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonRemoveStoragelocation_Click(sender As Object, e As EventArgs) Handles ButtonRemoveStoragelocation.Click
         Dim NewPath As String = ""
         For Each path In ComboBoxUPCStoreFolder.Items
             ' Only entries containing "\\" (UNC paths) are kept, so any other entry is dropped on

@@ -39,8 +39,7 @@ Partial Public Class UPCmain
 
         Try
             For Each FILE In BackupsFiles
-                Dim FileParts() As String = FILE.Split(Convert.ToChar("\"))
-                Dim FileParts2() As String = FileParts(4).Split(Convert.ToChar("."))
+                Dim FileParts2() As String = {IO.Path.GetFileNameWithoutExtension(FILE)}
                 EachLogFile = IO.File.ReadAllText(FILE)
                 Dim TextParts() As String = EachLogFile.Split(Convert.ToChar("\"))
 
@@ -128,8 +127,7 @@ Partial Public Class UPCmain
             RestoreFiles = System.IO.Directory.GetFiles(MigrationsLogFolder & "\restores")
 
             For Each FILE In RestoreFiles
-                Dim FileParts() As String = FILE.Split(Convert.ToChar("\"))
-                Dim FileParts2() As String = FileParts(4).Split(Convert.ToChar("."))
+                Dim FileParts2() As String = {IO.Path.GetFileNameWithoutExtension(FILE)}
                 EachLogFile = IO.File.ReadAllText(FILE)
                 Dim TextParts() As String = EachLogFile.Split(Convert.ToChar("\"))
 
@@ -300,9 +298,26 @@ Partial Public Class UPCmain
     End Sub
 
     Private Sub ButtonClearFailed_Click(sender As Object, e As EventArgs) Handles ButtonClearFailed.Click
+        ClearRuns(True)
     End Sub
 
     Private Sub ButtonClearSuccess_Click(sender As Object, e As EventArgs) Handles ButtonClearSuccess.Click
+        ClearRuns(False)
+    End Sub
+
+    ' Drops the status lines of the failed (or else the completed) runs and their PCs from the
+    ' monitor. A failed run's line tells of a failure or an error, a completed one's of completion.
+    Private Sub ClearRuns(failed As Boolean)
+        For Each lists In {New ListBox() {ListBoxBackupStatus, ListBoxBackups}, New ListBox() {ListBoxRestoreStatus, ListBoxRestores}}
+            For i = lists(0).Items.Count - 1 To 0 Step -1
+                Dim line As String = lists(0).Items(i)
+                Dim isFailed As Boolean = line.Contains(" failed") And Not line.Contains("Temporarily locked") Or line.Contains(" - Error: ")
+                If If(failed, isFailed, Not isFailed And line.ToLower.Contains("completed")) Then
+                    lists(0).Items.RemoveAt(i)
+                    lists(1).Items.Remove(line.Substring(0, line.IndexOf(" ")) & " ")
+                End If
+            Next
+        Next
     End Sub
 
     ' only one XML at a time can be used, mutually exclusive
