@@ -34,8 +34,8 @@ export HOME="$TEST_HOME"
 export AD_DATA="$TEST_HOME/ad"
 mkdir -p "$AD_DATA"
 cp stubs/ad/accounts.txt stubs/ad/computers.txt "$AD_DATA"
-# Documents that the programs open are recorded in $OPENED_LOG instead.
-export WINHOST_OPEN="$ROOT/tests/record-open.sh" OPENED_LOG="$TEST_HOME/opened.log"
+# A document that the programs open is copied to $OPENED instead.
+export WINHOST_OPEN="$ROOT/tests/record-open.sh" OPENED="$TEST_HOME/opened.txt"
 # The PCs that tests make under /NAME/c$, beside the domain's computers.
 export EXTRA_HOSTS="PC5A PC5B PC5R1 PC5R2 NOPC5R srv5 srv5r srv6"
 run_tests "${WINMONO[@]}" "$XUNIT" tests/USMTafterburner.Tests/bin/Debug/net48/USMTafterburner.Tests.dll -parallel none "$@"

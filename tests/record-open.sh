@@ -1,3 +1,3 @@
 #!/bin/sh
-# The document opener of the tests (WINHOST_OPEN): records the opened path in $OPENED_LOG.
-echo "$1" >> "$OPENED_LOG"
+# The document opener of the tests (WINHOST_OPEN): keeps a copy of the opened document in $OPENED.
+cp "$1" "$OPENED"

@@ -101,8 +101,11 @@ Public Class MonitorTests
         StartMain()
         Assert.Equal("PC6A - Backup failed - Error: cmd.exe was not found || PC6B - Restore completed Succesfully", Tick())
         Main.ListBoxBackupStatus.SelectedIndex = 0
+        Dim opened = DocumentOpener.Record()
         CallPrivate(Main.ListBoxBackupStatus, "OnDoubleClick", EventArgs.Empty)
         Assert.Equal("scan log of PC6A", File.ReadAllText(Path.Combine(WorkFolder, "c:/UPCtools/tmplogs/PC6A-" & Today & ".log")))
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(opened)))
+        Assert.Equal("scan log of PC6A", File.ReadAllText(opened))
         Main.ButtonClearFailed.PerformClick()
         Assert.Equal(" || PC6B - Restore completed Succesfully", Tick())
         Assert.Empty(Main.ListBoxBackups.Items)

@@ -132,11 +132,10 @@ Public Class SettingsTests
         Main.RestoreLogToolStripMenuItem.PerformClick()
         Assert.Equal({"File Does Not Exist", "File Does Not Exist"}, Boxes.Texts)
         File.WriteAllText(logs & "/Backups.log", "2026/01/02 10:00:00 PC6A Backup started")
-        Try
-            Main.BackupLogToolStripMenuItem.PerformClick()
-        Catch ex As ComponentModel.Win32Exception
-            ' Opening a document with the system's program may fail on this host.
-        End Try
+        Dim opened = DocumentOpener.Record()
+        Main.BackupLogToolStripMenuItem.PerformClick()
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(opened)))
+        Assert.Equal("2026/01/02 10:00:00 PC6A Backup started", File.ReadAllText(opened))
         Assert.Equal(2, Boxes.Texts.Count)
         File.WriteAllText(logs & "/backups/PC6A.txt", "")
         File.WriteAllText(logs & "/restores/PC6B.txt", "")
