@@ -105,14 +105,6 @@ Public Class CredentialTests
         Assert.False(Main.GroupBoxRemoteCon.Enabled)
     End Sub
 
-    ''' <summary>Closes the main window and starts it again, as a new start of the program.</summary>
-    Private Sub Restart()
-        Main.Dispose()
-        Application.DoEvents()
-        Boxes.Texts.Clear()
-        Start()
-    End Sub
-
     Private Sub Start()
         StartMain()
         PassLicence()

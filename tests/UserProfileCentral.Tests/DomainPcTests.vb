@@ -47,12 +47,6 @@ Public Class DomainPcTests
         Assert.Equal(3, Main.ComboBoxPCs.Items.Count)
     End Sub
 
-    Private Sub Restart()
-        Main.Dispose()
-        Application.DoEvents()
-        Boxes.Texts.Clear()
-        Start()
-    End Sub
 
     Private Sub Start()
         StartMain()

@@ -44,6 +44,15 @@ Public MustInherit Class UpcTestBase
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Closes the main window and starts it again past the licence check, as a new start of the program.</summary>
+    Protected Sub Restart()
+        Main.Dispose()
+        Application.DoEvents()
+        Boxes.Texts.Clear()
+        StartMain()
+        PassLicence()
+    End Sub
+
     ''' <summary>Sets the main window's state past the licence check, as a valid serial would.</summary>
     Protected Sub PassLicence()
         SetField(Main, "serialOK", -1)
