@@ -49,6 +49,12 @@ cp /etc/hosts "$WORK/hosts"
     done
 } >>"$WORK/hosts"
 
+# The X display's cookie for any host name, as the workstation's host name differs from this one's.
+if [ -n "${DISPLAY:-}" ] && command -v xauth >/dev/null && [ -n "$(xauth nlist "$DISPLAY" 2>/dev/null)" ]; then
+    xauth nlist "$DISPLAY" | sed -e 's/^..../ffff/' | xauth -q -f "$WORK/Xauthority" nmerge -
+    export XAUTHORITY="$WORK/Xauthority"
+fi
+
 set +e
 unshare --uts --mount -- bash -c 'hostname CORP.example && mount --bind "$1" /etc/hosts && shift && exec "$@"' \
     domain "$WORK/hosts" "$@"

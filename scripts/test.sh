@@ -22,7 +22,11 @@ run_tests() {
     echo "$output"
     local summary
     summary="$(echo "$output" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)"
-    if [ -z "$summary" ]; then failed=$((failed + 1)); return; fi
+    if [ -z "$summary" ]; then
+        # An assembly with no test left by a -class filter counts nothing; anything else failed.
+        echo "$output" | grep -qE 'Total: 0$' || failed=$((failed + 1))
+        return
+    fi
     local total errors fails skipped
     read -r total errors fails skipped <<<"$(echo "$summary" | sed -E 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/')"
     passed=$((passed + total - errors - fails - skipped))
