@@ -6,7 +6,9 @@ if [ ! -f "$BUILD/winhost.so" ] || [ "$ROOT/stubs/windows/winhost.c" -nt "$BUILD
     gcc -shared -fPIC -O2 -o "$BUILD/winhost.so" "$ROOT/stubs/windows/winhost.c" -ldl
 fi
 # mono with the Windows host stand-in: "${WINMONO[@]}" program.exe
-WINMONO=(env LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: mono)
+# Its PATH holds the stand-in for cmd.exe (stubs/cmd), which UPCrunUSMT runs on a PC.
+CMD_DIR="$ROOT/stubs/cmd/bin/Debug/net48"
+WINMONO=(env LD_PRELOAD="$BUILD/winhost.so" MONO_IOMAP=all SystemDrive=C: PATH="$CMD_DIR:$PATH" mono)
 # The working folder of the start commands (run/, or $RUN), with LOCALAPPDATA and APPDATA in it.
 RUN="${RUN:-$ROOT/run}"
 start_in_run() {
