@@ -78,9 +78,4 @@ Module Program
         Return Nothing
     End Function
 
-    ' Quotes an argument for Mono's command line, which is split like a POSIX shell's.
-    Private Function Quote(arg As String) As String
-        Return """" & arg.Replace("\", "\\").Replace("""", "\""") & """"
-    End Function
-
 End Module

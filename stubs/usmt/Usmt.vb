@@ -10,6 +10,15 @@
 ' "date, time, COMPUTERNAME, detectedUser, DOMAIN\user, includedInMigration, Yes|No",
 ' "..., totalPercentageCompleted, n" and last "..., errorCode, n, numberOfIgnoredErrors, n,
 ' message, text") and the log of /l:, and return the error code (0, or 1 for a failed run).
+Partial Module Program
+
+    Function Main(args As String()) As Integer
+        Dim migration As New Migration(args)
+        Return migration.Run(Sub() Migrate(migration))
+    End Function
+
+End Module
+
 Public Class Migration
 
     Private ReadOnly Arguments As String()
@@ -30,11 +39,16 @@ Public Class Migration
         Return Arguments.Any(Function(a) a.Equals("/" & name, StringComparison.OrdinalIgnoreCase))
     End Function
 
-    ''' <summary>Whether DOMAIN\user takes part: /ui: includes it, else /ue: or /uel: (by the time of its last logon) leaves it out.</summary>
-    Public Function Included(user As String, lastLogon As Date) As Boolean
-        If Values("ui").Any(Function(pattern) user.ToUpperInvariant() Like pattern.ToUpperInvariant()) Then Return True
-        If Values("ue").Any(Function(pattern) user.ToUpperInvariant() Like pattern.ToUpperInvariant()) Then Return False
-        Return Not Values("uel").Any(Function(days) lastLogon < Now.AddDays(-CInt(days)))
+    ''' <summary>
+    ''' Writes the detectedUser line of DOMAIN\user and returns whether it takes part: /ui: includes
+    ''' it, else /ue: or /uel: (by the time of its last logon) leaves it out.
+    ''' </summary>
+    Public Function Detected(user As String, lastLogon As Date) As Boolean
+        Dim included As Boolean = Values("ui").Any(Function(pattern) user.ToUpperInvariant() Like pattern.ToUpperInvariant()) OrElse
+            Not Values("ue").Any(Function(pattern) user.ToUpperInvariant() Like pattern.ToUpperInvariant()) AndAlso
+            Not Values("uel").Any(Function(days) lastLogon < Now.AddDays(-CInt(days)))
+        Progress("detectedUser", user, "includedInMigration", If(included, "Yes", "No"))
+        Return included
     End Function
 
     Public Sub Progress(ParamArray fields As String())

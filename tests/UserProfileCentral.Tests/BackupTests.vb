@@ -61,9 +61,14 @@ Public Class BackupTests
         Dim before As Integer = Boxes.Texts.Count
         Main.ButtonStartBackup.PerformClick()
         Assert.True(MsgBoxCloser.WaitFor(Function() Boxes.Texts.Skip(before).Any(Function(t) t.Contains(startedOrCanceled)), 40000), Boxes.All)
-        ' A started run ends here when UPCrunUSMT on the PC finds no cmd.exe to run USMTRun.cmd with.
-        If startedOrCanceled = "has been started" Then Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists("/srv5/share/UPCstore/UPC-PC5A/" & Today & "/Error.log"), 20000))
+        ' A started run ends when ScanState, started on the PC by USMTRun.cmd, ends its progress log.
+        If startedOrCanceled = "has been started" Then Assert.True(MsgBoxCloser.WaitFor(Function() ProgressLog().Contains("errorCode"), 30000), ProgressLog())
         Return String.Join(vbLf, Boxes.Texts.Skip(before))
+    End Function
+
+    Private Function ProgressLog() As String
+        Dim log As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/USMTprog.log"
+        Return If(File.Exists(log), File.ReadAllText(log), "")
     End Function
 
     <Fact>
@@ -96,8 +101,18 @@ Public Class BackupTests
         Assert.Contains("PC5A Backup started", File.ReadAllText("c:/programdata/UPCentral/Backups.log"))
         Assert.Equal(Store & "\UPC-PC5A\" & Today, File.ReadAllText("c:/programdata/UPCentral/backups/PC5A.txt"))
         Assert.Contains("PC5A ", Main.ListBoxBackups.Items.Cast(Of String)())
-        ' PsExec ran UPCrunUSMT on the PC, which reported into the store.
-        Assert.Equal("ScanState running", File.ReadAllText(backup & "Progress.log"))
+        ' PsExec ran UPCrunUSMT on the PC, which ran USMTRun.cmd: ScanState packed alice's profile.
+        Assert.Contains("detectedUser, CORP\bob, includedInMigration, No", ProgressLog())
+        Assert.Contains("errorCode, 0, numberOfIgnoredErrors, 0", ProgressLog())
+        Using archive = IO.Compression.ZipFile.OpenRead(backup & "USMT/USMT.MIG")
+            Assert.Equal({"CORP/alice/NTUSER.DAT"}, archive.Entries.Select(Function(entry) entry.FullName))
+        End Using
+        Assert.Contains("CORP\alice", File.ReadAllText(backup & "USMTscan.log"))
+        ' The monitor's next pass records the finished backup.
+        Main.Monitorrunning()
+        Assert.Equal({"PC5A - USMT Backup completed Succesfully."}, Main.ListBoxBackupStatus.Items.Cast(Of String)())
+        Assert.Contains("PC5A Backup Completed", File.ReadAllText("c:/programdata/UPCentral/Backups.log"))
+        Assert.False(File.Exists("c:/programdata/UPCentral/backups/PC5A.txt"))
     End Sub
 
     <Fact>
@@ -188,9 +203,9 @@ Public Class BackupTests
 
     <Fact>
     Public Sub TheStoreMustBeWritableAndTodaysBackupIsOverwrittenOnlyOnYes()
-        Main.TextBoxUPCStoreFolder.Text = "\\srv5\share\Missing"
         Main.ComboBoxPCs.Text = "PC5A"
         Check(0)
+        Main.TextBoxUPCStoreFolder.Text = "\\srv5\share\Missing"
         Assert.Contains("does not have write access to the 'Network User Profile Store root Folder'", StartBackup("write access"))
         Main.TextBoxUPCStoreFolder.Text = Store
         Dim mig As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/USMT/USMT.mig"
@@ -201,7 +216,7 @@ Public Class BackupTests
         Assert.True(File.Exists(mig))
         Assert.True(Main.ButtonStartBackup.Enabled)
         StartBackup("has been started")
-        Assert.False(File.Exists(mig))
+        Assert.NotEqual(0, New FileInfo(mig).Length)
         Assert.True(File.Exists("/srv5/share/UPCstore/UPC-PC5A/" & Today & "/MigApp.xml"))
     End Sub
 End Class

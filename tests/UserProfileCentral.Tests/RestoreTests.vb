@@ -64,9 +64,17 @@ Public Class RestoreTests
 
     <Fact>
     Public Sub RestoreOfABackupSetStartsOnTheTargetPc()
-        Dim backup = Archive("PC5R2", "2024-05-02", "USMT/USMT.MIG", "Success.log", "MigApp.xml", "MigUser.xml")
+        Dim backup = Archive("PC5R2", "2024-05-02", "Success.log", "MigApp.xml", "MigUser.xml")
         File.WriteAllText(backup & "/USMTuserlist.txt", "CORP\alice" & vbCrLf)
-        Dim restored = Archive("PC5R1", Today & "/restored", "USMTload.log")
+        ' The migration store as ScanState packs it: a folder DOMAIN/user a profile.
+        Directory.CreateDirectory(backup & "/USMT")
+        Using store = IO.Compression.ZipFile.Open(backup & "/USMT/USMT.MIG", IO.Compression.ZipArchiveMode.Create)
+            Using notes As New StreamWriter(store.CreateEntry("CORP/alice/Documents/notes.txt").Open())
+                notes.Write("notes of alice")
+            End Using
+        End Using
+        Dim restored = Archive("PC5R1", Today & "/restored")
+        File.WriteAllText(restored & "/USMTload.log", "log of an earlier restore")
         StartInRestoreMode()
         Assert.Equal({"PC5R2"}, Items(Main.ComboBoxBackedUpPCs.Items))
         Main.ComboBoxBackedUpPCs.SelectedIndex = 0
@@ -100,15 +108,20 @@ Public Class RestoreTests
         Assert.True(File.Exists(usmt & "UPCrunUSMT.exe"))
         Assert.True(File.Exists(usmt & "MigDocs.xml"))
         Assert.Contains("start /min " & commandLine, File.ReadAllText(usmt & "USMTRun.cmd"))
-        Assert.False(File.Exists(restored & "/USMTload.log"))
         Assert.Contains("PC5R1 Restore started", File.ReadAllText("c:/programdata/UPCentral/Restores.log"))
         Assert.Equal(StoreUnc & "\UPC-PC5R1\" & Today, File.ReadAllText("c:/programdata/UPCentral/restores/PC5R1.txt"))
         Assert.Equal({"PC5R1 "}, Items(Main.ListBoxRestores.Items))
         ' PsExec ran the launcher on the PC, which reports into the restored folder.
         Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(restored & "/Progress.log"), 30000))
         Assert.Equal("LoadState running", File.ReadAllText(restored & "/Progress.log"))
-        ' Here the launcher then finds no cmd.exe to run USMTRun.cmd with.
-        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(restored & "/Error.log"), 30000))
+        ' The launcher ran USMTRun.cmd: LoadState put alice's files on the target PC, in the new domain.
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(restored & "/USMTprog.log") AndAlso File.ReadAllText(restored & "/USMTprog.log").Contains("errorCode"), 30000))
+        Assert.Equal("notes of alice", File.ReadAllText("/PC5R1/c$/Users/alice/Documents/notes.txt"))
+        Assert.Contains("Restoring CORP\alice as NEWDOM\alice", File.ReadAllText(restored & "/USMTload.log"))
+        Assert.DoesNotContain("earlier restore", File.ReadAllText(restored & "/USMTload.log"))
+        Main.Monitorrunning()
+        Assert.Equal({"PC5R1 - Restore completed Succesfully"}, Items(Main.ListBoxRestoreStatus.Items))
+        Assert.Contains("PC5R1 Restore Completed", File.ReadAllText("c:/programdata/UPCentral/Restores.log"))
     End Sub
 
     <Fact>

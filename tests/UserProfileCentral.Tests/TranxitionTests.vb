@@ -3,11 +3,12 @@ Public Class TranxitionTests
 
     Private Const ToolFolder As String = "c:\programdata\UPCentral\MigrationManager\"
 
-    ''' <summary>The licensed tool as the user copies it into the store: placeholder files.</summary>
+    ''' <summary>The licensed tool as the user copies it into the store: its stand-in and two configurations.</summary>
     Private Sub PutMigrationManager()
         Directory.CreateDirectory(Store & "/MigrationManager")
-        For Each name In {"MigrationManager.exe", "Configuration.xml", "Custom.xml"}
-            File.WriteAllText(Store & "/MigrationManager/" & name, "")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MigrationManager/MigrationManager.exe"), Store & "/MigrationManager/MigrationManager.exe")
+        For Each name In {"Configuration.xml", "Custom.xml"}
+            File.WriteAllText(Store & "/MigrationManager/" & name, "<Configuration />")
         Next
     End Sub
 
@@ -16,7 +17,8 @@ Public Class TranxitionTests
         PutMigrationManager()
         Dim extraction = Archive("PC5R2", "2024-05-02", "TranxitionXML.txt", "Success.log", "PC5R2_Ext/PC5R2_Inj.log")
         File.WriteAllText(extraction & "/TranxitionXML.txt", "Custom.xml" & vbCrLf)
-        Directory.CreateDirectory(extraction & "/PC5R2_Ext/CORP_alice")
+        Directory.CreateDirectory(extraction & "/PC5R2_Ext/CORP_alice/Documents")
+        File.WriteAllText(extraction & "/PC5R2_Ext/CORP_alice/Documents/notes.txt", "notes of alice")
         StartMain()
         PassLicence()
         Main.TransToolStripMenuItem.PerformClick()
@@ -66,13 +68,34 @@ Public Class TranxitionTests
                      File.ReadAllText(pc & "USMTRun.cmd"))
         Assert.Equal(StoreUnc & "\UPC-PC5R2\2024-05-02\PC5R2_Ext", File.ReadAllText("c:/programdata/UPCentral/restoredfrom/PC5R1.txt"))
 
-        ' The run ends (here without cmd.exe, as failed): the monitor records it and fetches the
-        ' tool's newest injection log.
-        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(restored & "/Error.log"), 30000))
+        ' The tool injected alice on the PC; the monitor records the run and fetches its newest
+        ' injection log.
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(restored & "/Success.log"), 30000))
+        Assert.Equal("notes of alice", File.ReadAllText("/PC5R1/c$/Users/alice/Documents/notes.txt"))
         Main.Monitorrunning()
-        Assert.StartsWith("PC5R1 - Injection failed - Error: ", Items(Main.ListBoxRestoreStatus.Items).Single())
-        Assert.True(File.Exists(restored & "/Tranxition.log"))
-        Assert.Contains("PC5R1 - Injection failed", File.ReadAllText("c:/programdata/UPCentral/Restores.log"))
+        Assert.Equal({"PC5R1 - Injection completed Succesfully"}, Items(Main.ListBoxRestoreStatus.Items))
+        Assert.Contains("Injected CORP\alice as NEWDOM\alice", File.ReadAllText(restored & "/Tranxition.log"))
+        Assert.Contains("PC5R1 Injection Completed", File.ReadAllText("c:/programdata/UPCentral/Restores.log"))
+    End Sub
+
+    <Fact>
+    Public Sub AnExtractionRunsOnThePcAndItsLogIsFetched()
+        PutMigrationManager()
+        StartMain()
+        PassLicence()
+        Main.TransToolStripMenuItem.PerformClick()
+        Main.RadioButtonBackup.PerformClick()
+        Main.ComboBoxPCs.Text = "PC5R1"
+        CheckUser(0)
+        Main.ButtonStartBackup.PerformClick()
+        Assert.True(MsgBoxCloser.WaitFor(Function() Boxes.All.Contains("has been started."), 30000), Boxes.All)
+        Dim extraction = Store & "/UPC-PC5R1/" & Today
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(extraction & "/Success.log"), 30000))
+        Assert.True(File.Exists(extraction & "/PC5R1_Ext/CORP_alice/NTUSER.DAT"))
+        Main.Monitorrunning()
+        Assert.Equal({"PC5R1 - Extraction completed Succesfully"}, Items(Main.ListBoxBackupStatus.Items))
+        Assert.Contains("Extracted CORP\alice", File.ReadAllText(extraction & "/Tranxition.log"))
+        Assert.Contains("PC5R1 Extraction Completed", File.ReadAllText("c:/programdata/UPCentral/Backups.log"))
     End Sub
 
     <Fact>

@@ -2,22 +2,15 @@
 ' that take part from <store>\USMT\USMT.MIG into %SystemDrive%\Users\<user>, over what is there.
 ' /mu:DOMAIN\old:DOMAIN\new restores a user under another account, /md:old:new (old may be *)
 ' into another domain; the account itself is not made (/lac and /lae change nothing).
-Module Program
+Partial Module Program
 
-    Function Main(args As String()) As Integer
-        Dim migration As New Migration(args)
-        Return migration.Run(Sub() Load(migration))
-    End Function
-
-    Private Sub Load(migration As Migration)
+    Private Sub Migrate(migration As Migration)
         Using zip As ZipArchive = ZipFile.OpenRead(migration.Store & "\USMT\USMT.MIG")
             Dim profiles = zip.Entries.GroupBy(Function(entry) String.Join("\", entry.FullName.Split("/"c).Take(2))).ToList()
             For i As Integer = 0 To profiles.Count - 1
                 Dim user As String = profiles(i).Key
                 Dim hive As ZipArchiveEntry = profiles(i).FirstOrDefault(Function(entry) entry.FullName.Equals(user.Replace("\", "/") & "/NTUSER.DAT", StringComparison.OrdinalIgnoreCase))
-                Dim included As Boolean = migration.Included(user, If(hive Is Nothing, Date.MinValue, hive.LastWriteTime.DateTime))
-                migration.Progress("detectedUser", user, "includedInMigration", If(included, "Yes", "No"))
-                If Not included Then Continue For
+                If Not migration.Detected(user, If(hive Is Nothing, Date.MinValue, hive.LastWriteTime.DateTime)) Then Continue For
                 Dim restoredAs As String = Account(migration, user)
                 Dim folder As String = Environment.GetEnvironmentVariable("SystemDrive") & "\Users\" & restoredAs.Substring(restoredAs.IndexOf("\") + 1)
                 migration.Log("Restoring " & user & " as " & restoredAs & " into " & folder)

@@ -1,14 +1,9 @@
 ' Stand-in for ScanState, USMT's backup tool (see ..\Usmt.vb): packs the profiles of the users
 ' that take part into <store>\USMT\USMT.MIG. /o overwrites a store that holds one already;
 ' /listfiles: names each file packed.
-Module Program
+Partial Module Program
 
-    Function Main(args As String()) As Integer
-        Dim migration As New Migration(args)
-        Return migration.Run(Sub() Scan(migration))
-    End Function
-
-    Private Sub Scan(migration As Migration)
+    Private Sub Migrate(migration As Migration)
         Dim archive As String = migration.Store & "\USMT\USMT.MIG"
         If File.Exists(archive) Then
             If Not migration.Has("o") Then Throw New IOException("The store " & migration.Store & " holds a migration already; /o overwrites it")
@@ -20,9 +15,7 @@ Module Program
             Dim hive As String = Path.Combine(folder, "NTUSER.DAT")
             If Not File.Exists(hive) Then Continue For
             Dim user As String = Environment.UserDomainName & "\" & Path.GetFileName(folder)
-            Dim included As Boolean = migration.Included(user, File.GetLastWriteTime(hive))
-            migration.Progress("detectedUser", user, "includedInMigration", If(included, "Yes", "No"))
-            If included Then profiles.Add(New KeyValuePair(Of String, String)(user, folder))
+            If migration.Detected(user, File.GetLastWriteTime(hive)) Then profiles.Add(New KeyValuePair(Of String, String)(user, folder))
         Next
         Directory.CreateDirectory(migration.Store & "\USMT")
         Using zip As ZipArchive = ZipFile.Open(archive, ZipArchiveMode.Create)
