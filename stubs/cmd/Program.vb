@@ -42,7 +42,8 @@ Module Program
             If target.StartsWith("\") AndAlso Not target.StartsWith("\\") Then
                 target = Environment.GetEnvironmentVariable("SystemDrive") & target
             ElseIf target = ".." Then
-                target = Path.GetDirectoryName(Folder.TrimEnd("\"c, "/"c))
+                target = Folder.TrimEnd("\"c, "/"c)
+                target = target.Substring(0, Math.Max(0, target.LastIndexOfAny({"\"c, "/"c})))
             Else
                 target = Local(target)
             End If
