@@ -13,7 +13,13 @@ for project in tests/*/*.Tests.vbproj; do
     dotnet build -nologo -v q "$project"
 done
 
-XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# The xunit console runner, in a copy whose config keeps the run going past an exception on another
+# thread: Mono's LDAP library (under System.DirectoryServices) can throw in a connection's finalizer
+# when its reader thread ends at the same moment, which would otherwise end the whole run.
+mkdir -p "$BUILD/xunit"
+cp "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/"* "$BUILD/xunit"
+sed -i 's#<runtime>#<runtime><legacyUnhandledExceptionPolicy enabled="1" />#' "$BUILD/xunit/xunit.console.exe.config"
+XUNIT="$BUILD/xunit/xunit.console.exe"
 passed=0; failed=0
 # Runs one test assembly with the Windows host stand-in and adds up its results.
 run_tests() {
