@@ -89,7 +89,7 @@ Module Program
         Dim name As String = Unquote(words(0))
         If Path.GetExtension(name) = "" Then name &= ".exe"
         ' A bare name is looked for in the current folder, then on PATH.
-        Dim folders As IEnumerable(Of String) = If(name.Contains("") OrElse name.Contains("/"), {""},
+        Dim folders As IEnumerable(Of String) = If(name.Contains("\") OrElse name.Contains("/"), {""},
             {Folder}.Concat(Environment.GetEnvironmentVariable("PATH").Split(Path.PathSeparator)))
         Dim file As String = folders.Select(Function(f) If(f = "", Local(name), Path.Combine(f, name))).FirstOrDefault(AddressOf IO.File.Exists)
         If file Is Nothing Then
