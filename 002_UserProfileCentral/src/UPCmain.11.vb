@@ -329,6 +329,7 @@ Partial Public Class UPCmain
             GroupboxEncryptedFiles.Visible = False
             GroupBoxVHDbackup.Visible = False
             GroupMigrationXML.Visible = False
+            If TextBoxUPCStoreFolder.Text.Contains("\\") Then LoadTranxitionXMLs()
             ' The chosen tool is saved as "1" for Tranxition and "0" for USMT. The registry write
             ' comes last, so an earlier failure shows a message without saving.
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "TranxitionChecked", "1")

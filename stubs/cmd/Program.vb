@@ -3,12 +3,15 @@
 ' It runs a script's lines one after the other: commands joined by &, %NAME% from the
 ' environment (%errorlevel% the last exit code), cd, cd\ (the root of %SystemDrive%, the PC's
 ' drive c:), cd.., start [/min] [/wait] program [arguments], IF ERRORLEVEL n (...) else (...),
-' echo text > file, and any other program, found in the current folder or on PATH, run with mono.
-' A path on drive c: stands under %SystemDrive%. Returns the last exit code (ERRORLEVEL).
+' echo text > file, net use X: "\\server\share" (X:\path then stands for \\server\share\path in
+' later paths and arguments), and any other program, found in the current folder or on PATH, run
+' with mono. A path on drive c: stands under %SystemDrive%. Returns the last exit code (ERRORLEVEL).
 Module Program
 
     Private ErrorLevel As Integer
     Private Folder As String = Environment.CurrentDirectory
+    ' The drive letters that net use mapped, e.g. "T:", with their shares.
+    Private ReadOnly Drives As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
     Function Main(args As String()) As Integer
         Dim i As Integer = Array.FindIndex(args, Function(a) a.Equals("/c", StringComparison.OrdinalIgnoreCase))
@@ -69,6 +72,17 @@ Module Program
                 Console.WriteLine(parts(0).Trim())
             End If
             ErrorLevel = 0
+        ElseIf word = "net" Then
+            ' net use X: "\\server\share"
+            Dim words As List(Of String) = SplitOutside(command, " "c).Where(Function(p) p <> "").ToList()
+            Dim share As String = Unquote(words(3))
+            If Directory.Exists(share) Then
+                Drives(words(2)) = share
+                ErrorLevel = 0
+            Else
+                Console.Error.WriteLine("System error 53 has occurred." & vbCrLf & "The network path was not found.")
+                ErrorLevel = 2
+            End If
         ElseIf word = "start" Then
             Dim words As List(Of String) = SplitOutside(command, " "c).Skip(1).Where(Function(p) p <> "").ToList()
             Dim wait As Boolean = False
@@ -103,7 +117,7 @@ Module Program
             Next
             Return
         End If
-        Dim start As New ProcessStartInfo("mono", String.Join(" ", {file}.Concat(words.Skip(1).Select(AddressOf Unquote)).Select(AddressOf Quote)))
+        Dim start As New ProcessStartInfo("mono", String.Join(" ", {file}.Concat(words.Skip(1).Select(Function(w) Mapped(Unquote(w)))).Select(AddressOf Quote)))
         start.UseShellExecute = False
         start.WorkingDirectory = Folder
         Using program As Process = Process.Start(start)
@@ -138,8 +152,16 @@ Module Program
         Return word.Replace("""", "")
     End Function
 
-    ' A path on drive c: stands under %SystemDrive%; a relative one under the current folder.
+    ' A path on a drive that net use mapped stands under its share.
+    Private Function Mapped(path As String) As String
+        If path.Length > 1 AndAlso Drives.ContainsKey(path.Substring(0, 2)) Then Return Drives(path.Substring(0, 2)) & path.Substring(2)
+        Return path
+    End Function
+
+    ' A path on drive c: stands under %SystemDrive%, one on a mapped drive under its share, and a
+    ' relative one under the current folder.
     Private Function Local(path As String) As String
+        path = Mapped(path)
         If path.StartsWith("c:", StringComparison.OrdinalIgnoreCase) Then Return Environment.GetEnvironmentVariable("SystemDrive") & path.Substring(2)
         If path.StartsWith("\") OrElse path.StartsWith("/") Then Return path
         Return Folder.TrimEnd("\"c, "/"c) & "\" & path

@@ -198,7 +198,13 @@ Public Class BackupTests
         Assert.Contains("disk2vhd64 -accepteula s: c: -h ""T:\UPCstore\UPC-PC5A\" & Today & "\C_VHDbackup.vhd""", script)
         Assert.EndsWith("echo ended > " & Store & "\UPC-PC5A\" & Today & "\VHDended.log", script)
         Assert.True(File.Exists("/PC5A/c$/programdata/UPCentral/disk2vhd64.exe"))
-        Assert.False(File.Exists("/srv5/share/UPCstore/UPC-PC5A/" & Today & "/USMTuserlist.txt"))
+        Dim backup As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/"
+        Assert.False(File.Exists(backup & "USMTuserlist.txt"))
+        ' The image runs on the PC beside ScanState, onto the store's share mapped as T:.
+        Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(backup & "VHDended.log"), 30000))
+        Assert.True(File.Exists(backup & "C_VHDbackup.vhd"))
+        Main.Monitorrunning()
+        Assert.Equal({"PC5A - USMT Backup completed Succesfully. VHD disk backup ended"}, Main.ListBoxBackupStatus.Items.Cast(Of String)())
     End Sub
 
     <Fact>

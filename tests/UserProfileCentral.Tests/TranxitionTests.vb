@@ -42,8 +42,10 @@ Public Class TranxitionTests
         Assert.Equal("Start /WAIT " & ToolFolder & "MigrationManager.exe /AUTOEXTRACT /config " & ToolFolder & "Custom.xml /DATASTORE """ & StoreUnc & "\UPC-PC5R1\" & Today & """ /AllUsers ",
                      Main.TextBoxUSMTCommandLine.Text)
 
-        ' Injection: users from the extraction's folders, the domain moved.
-        Main.ComboBoxPCs.Text = ""
+        ' Injection right after a new start, which comes up in Tranxition mode: users from the
+        ' extraction's folders, the domain moved.
+        Restart()
+        Assert.True(Main.TransToolStripMenuItem.Checked)
         Main.RadioButtonRestore.PerformClick()
         Main.ComboBoxBackedUpPCs.SelectedIndex = 0
         Main.ComboBoxBackupSet.SelectedIndex = 0
