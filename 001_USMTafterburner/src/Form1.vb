@@ -39,8 +39,9 @@ Public Class Form1
                 myfile.Close()
 
                 For i = 0 To ListBoxLines.Items.Count - 1
-                    ' Any line containing "<!--" anywhere is treated as a comment and skipped.
-                    If ListBoxLines.Items.Item(i).IndexOf("<!--") = -1 Then
+                    ' Any line containing "<!--" anywhere is treated as a comment and skipped, and
+                    ' so is a line with fewer than the six fields below, e.g. a blank one.
+                    If ListBoxLines.Items.Item(i).IndexOf("<!--") = -1 And ListBoxLines.Items.Item(i).Split(New Char() {";"c}).Length >= 6 Then
                         ' Each entry is split on ";" as: 0 item name, 1 app name shown in
                         ' messages, 2 file under LOCALAPPDATA that exists once the app has been
                         ' started, 3 backup path, 4 restore path, 5 DIRECTORY or FILE.
@@ -110,9 +111,8 @@ Public Class Form1
             ' Only the last flagged name is kept in oldfile.
             If Not oldfile = "" Then
                 For i = 0 To CheckedListBoxBackups.Items.Count - 1
-                    ' The match is by substring, so every item whose text contains that name is
-                    ' unchecked.
-                    If (CheckedListBoxBackups.Items(i).IndexOf(oldfile) <> -1) Then
+                    ' Only the item of that name is unchecked.
+                    If (CheckedListBoxBackups.Items(i).ToString.Trim = oldfile) Then
                         CheckedListBoxBackups.SetItemChecked(i, False)
                     End If
                 Next
@@ -120,6 +120,8 @@ Public Class Form1
 
             If CheckedListBoxBackups.CheckedItems.Count > 0 Then
                 ButtonRestoreSettings.Enabled = True
+            Else
+                ButtonRestoreSettings.Enabled = False
             End If
 
         Else

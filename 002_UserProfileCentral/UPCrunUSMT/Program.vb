@@ -14,7 +14,7 @@ Module Program
             Console.Error.WriteLine("Usage: UPCrunUSMT <store root>")
             Return 1
         End If
-        ' UserProfileCentral does not quote the store root, so one with spaces arrives in parts.
+        ' UserProfileCentral quotes the store root, so it arrives as one argument.
         Dim store As String = String.Join(" ", args).TrimEnd("\"c)
         Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
         Dim script As String = Path.Combine(folder, "USMTRun.cmd")

@@ -88,10 +88,15 @@ Public Class FirstRun
                 MsgBox("Tools installed sucessfully." & vbCrLf & vbCrLf & "In the main windows hereafter, please configure 'Remote Credentials' and add UNC storage path in 'User Profile Store Folder'")
                 Me.Close()
             End If
-            ' An exception skips this increment, so the same step runs again on the next tick.
             timerCount = timerCount + 1
         Catch ex As Exception
+            ' A failed copy stops the install, and Install, Cancel and the path are offered again.
+            Me.TimerInstall.Stop()
+            timerCount = 0
             MsgBox("Error occurred while copying tools to the selected Tools folder '" & TextBoxToolsPath.Text & "'")
+            ButtonInstall.Enabled = True
+            ButtonCancel.Enabled = True
+            TextBoxToolsPath.Enabled = True
         End Try
     End Sub
     Private Sub FirstRun_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing

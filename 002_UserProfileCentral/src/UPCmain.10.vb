@@ -41,8 +41,8 @@ Partial Public Class UPCmain
             End If
 
             CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
-            ' A stored value that names no .xml file falls back to MigApp and MigUser.
-            If Not CheckedXMLitems.ToUpper().Contains(".XML") Then CheckedXMLitems = "MIGAPP.XML MIGUSER.XML "
+            ' A missing value, or one that names no .xml file, falls back to MigApp and MigUser.
+            If CheckedXMLitems Is Nothing OrElse Not CheckedXMLitems.ToUpper().Contains(".XML") Then CheckedXMLitems = "MIGAPP.XML MIGUSER.XML "
             ' Matching is a case-insensitive substring search in the space-separated stored
             ' string. An item is checked if its file name appears anywhere in it, e.g. "MIGAPP.XML
             ' MIGUSER.XML " checks MigApp.xml and MigUser.xml and unchecks the rest.
@@ -94,9 +94,14 @@ Partial Public Class UPCmain
             CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", Nothing)
             If CheckedXMLitems = "1" Then
                 CheckBoxEncrypt.Checked = True
-                ' The password is only loaded when the encrypt flag is "1".
+                ' The password is only loaded when the encrypt flag is "1". It is stored
+                ' protected; a value saved before that is taken as it stands.
                 CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "Encryptpassword", Nothing)
-                TextBoxEncryptPassword.Text = CheckedXMLitems
+                Try
+                    TextBoxEncryptPassword.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(CheckedXMLitems), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+                Catch ex As Exception
+                    TextBoxEncryptPassword.Text = CheckedXMLitems
+                End Try
             Else
                 CheckBoxEncrypt.Checked = False
             End If
@@ -132,7 +137,7 @@ Partial Public Class UPCmain
     ''' and locked, so at least one of the two always stays selected.
     ''' </summary>
     Private Sub CheckBoxMigUserDefault_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxMigUserDefault.CheckedChanged
-        If CheckBoxMigDocsDefault.Checked Then
+        If CheckBoxMigDocsDefault.Checked And CheckBoxMigUserDefault.Checked Then
             CheckBoxMigUserDefault.Checked = False
             MsgBox("To use the 'MigUser.xml' file, please deselect the 'MigDocs.xml")
         ElseIf CheckBoxMigUserDefault.Checked = False Then
@@ -160,7 +165,7 @@ Partial Public Class UPCmain
     ''' Checking MigDocs is refused while MigUser is checked.
     ''' </summary>
     Private Sub CheckBoxMigDocsDefault_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxMigDocsDefault.CheckedChanged
-        If CheckBoxMigUserDefault.Checked Then
+        If CheckBoxMigUserDefault.Checked And CheckBoxMigDocsDefault.Checked Then
             CheckBoxMigDocsDefault.Checked = False
             MsgBox("To use a 'MigDocs.xml' file, running a more strict Doc handling, please deselect the 'MigUser.xml")
 

@@ -108,6 +108,11 @@ Partial Public Class UPCmain
         Dim XMLfilesDefault = "0"
         'USMT environment on the computer running UPC
         Dim USMTEnvironment As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\")
+        ' Without the USMT folder the lists are left as they are.
+        If Not USMTEnvironment.Exists Then
+            MsgBox("The USMT folder '" & TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\' was not found. Check the 'UPC Tools Folder'.")
+            Exit Sub
+        End If
 
         CheckedListBoxXML.Items.Clear()
         CheckedListBoxXMLdefault.Items.Clear()
@@ -454,6 +459,8 @@ Partial Public Class UPCmain
                 ' The CU box is offered only for exactly one checked user, and only with USMT.
                 If CheckedListBoxUsers.CheckedItems.Count = 1 And USMTToolStripMenuItem.Checked Then
                     GroupboxCU.Visible = True
+                Else
+                    GroupboxCU.Visible = False
                 End If
 
             Else

@@ -469,33 +469,33 @@ Partial Public Class UPCmain
 
 
                 If My.Computer.FileSystem.FileExists(pathToFile) Then
-                    Dim strScanLog1 As New IO.StreamReader(pathToFile)
-                    Dim LogLine As String
-                    Dim LineEndpos As String
-                    Dim LineStartPos As String
+                    Using strScanLog1 As New IO.StreamReader(pathToFile)
+                        Dim LogLine As String
+                        Dim LineEndpos As String
+                        Dim LineStartPos As String
 
-                    While strScanLog1.Peek <> -1
-                        LogLine = strScanLog1.ReadLine + vbNewLine
-                        If InStr(1, LogLine, "detectedUser") <> Nothing Then
-                            If InStr(1, LogLine, "includedInMigration, Yes") <> Nothing Then
-                                LineStartPos = InStr(1, LogLine, "detectedUser") + 13
-                                ' The -3 drops the two characters just before
-                                ' "includedInMigration". If the end falls before the start,
-                                ' Substring throws and the catch below shows the message.
-                                LineEndpos = InStr(LogLine, "includedInMigration, Yes") - 3
-                                CheckedListBoxUsers.Items.Add(LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)))
+                        While strScanLog1.Peek <> -1
+                            LogLine = strScanLog1.ReadLine + vbNewLine
+                            If InStr(1, LogLine, "detectedUser") <> Nothing Then
+                                If InStr(1, LogLine, "includedInMigration, Yes") <> Nothing Then
+                                    LineStartPos = InStr(1, LogLine, "detectedUser") + 13
+                                    ' The -3 drops the two characters just before
+                                    ' "includedInMigration". If the end falls before the start,
+                                    ' Substring throws and the catch below shows the message.
+                                    LineEndpos = InStr(LogLine, "includedInMigration, Yes") - 3
+                                    CheckedListBoxUsers.Items.Add(LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)))
 
-                                If LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)).Contains("\") Then
-                                    SplitEntity = LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)).Split(Convert.ToChar("\"))
-                                    If SplitEntity(0).ToUpper <> Computername.ToUpper Then
-                                        OldDomain = SplitEntity(0)
+                                    If LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)).Contains("\") Then
+                                        SplitEntity = LogLine.Substring(LineStartPos, (LineEndpos - LineStartPos)).Split(Convert.ToChar("\"))
+                                        If SplitEntity(0).ToUpper <> Computername.ToUpper Then
+                                            OldDomain = SplitEntity(0)
+                                        End If
                                     End If
-                                End If
 
+                                End If
                             End If
-                        End If
-                    End While
-                    strScanLog1.Close()
+                        End While
+                    End Using
                 End If
             End If
         Catch ex As Exception

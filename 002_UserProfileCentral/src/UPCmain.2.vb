@@ -332,7 +332,7 @@ Partial Public Class UPCmain
 
         ' For a local account, UserDomainName is the machine name, so a match means there is no
         ' domain and AD is skipped.
-        If Not Net.Dns.GetHostName() = System.Environment.UserDomainName And LoadDomainPCsToolStripMenuItem.Checked Then
+        If Not Net.Dns.GetHostName().ToUpper = System.Environment.UserDomainName.ToUpper And LoadDomainPCsToolStripMenuItem.Checked Then
             LabelWhatIsRunning.Text = "Loading PC's from AD"
             ' GetNetworkComputers signals failure with the string "FAIL".
             If GetNetworkComputers() = "FAIL" Then

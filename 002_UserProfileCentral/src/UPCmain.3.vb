@@ -258,7 +258,7 @@ Partial Public Class UPCmain
                     ' VHDended.log is written only after disk2vhd64 returns, so its presence in
                     ' the store marks the end of the image step. No newline follows because it is
                     ' the last line of the script.
-                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "echo ended > " & VHDfinished, True, System.Text.Encoding.Default)
+                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "echo ended > " & dp & VHDfinished & dp, True, System.Text.Encoding.Default)
                 End If
             Catch ex As Exception
                 MsgBox(CopyDirFailedMsg & ex.Message)

@@ -13,6 +13,12 @@ Partial Public Class UPCmain
 
 
     Private Sub BackgroundWorkerStartBackup_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerStartBackup.DoWork
+        ' The work below reads and changes the form's controls and timers and shows messages, so
+        ' it runs on the form's thread.
+        If InvokeRequired Then
+            Invoke(Sub() BackgroundWorkerStartBackup_DoWork(sender, e))
+            Exit Sub
+        End If
 
         ' TrimEnd keeps a trailing backslash from doubling, so "D:\UPC\" and "D:\UPC" both give
         ' "D:\UPC\Tools\psexec.exe".
@@ -36,11 +42,12 @@ Partial Public Class UPCmain
             If USMTToolStripMenuItem.Checked Then
                 ' psexec runs UPCrunUSMT.exe on the remote PC with an elevated token (-h) and
                 ' without loading the account's profile (-e). The store folder is the only
-                ' argument that UPCrunUSMT.exe receives. The USMT menu selects the copy under
+                ' argument that UPCrunUSMT.exe receives, quoted and without a trailing backslash
+                ' that would escape the closing quote. The USMT menu selects the copy under
                 ' USMT_v10.
-                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & TextBoxUPCStoreFolder.Text
+                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
             Else
-                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & TextBoxUPCStoreFolder.Text
+                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
             End If
             ProcessStartInfo.WorkingDirectory = ""
             ProcessStartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -364,7 +371,7 @@ Partial Public Class UPCmain
 
                     End If
                 Catch ex As Exception
-                    MsgBox("Error setting " & My.Computer.FileSystem.ReadAllText(selectedFolder & "\" & "TranxitionXML.txt").Trim & vbCrLf & "as default xml. Check if present at: " & vbCrLf & TextBoxUPCStoreFolder.Text.TrimEnd(("\")) & "\" & "MigrationManager" & "\'")
+                    MsgBox("Error setting " & UsedTranXitionXML & vbCrLf & "as default xml. Check if present at: " & vbCrLf & TextBoxUPCStoreFolder.Text.TrimEnd(("\")) & "\" & "MigrationManager" & "\'")
 
                 End Try
 

@@ -358,6 +358,12 @@ Partial Public Class UPCmain
     ''' has already timed out.
     ''' </summary>
     Private Sub BackgroundWorkerRestore_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerRestore.DoWork
+        ' The work below reads and changes the form's controls and timers and shows messages, so
+        ' it runs on the form's thread.
+        If InvokeRequired Then
+            Invoke(Sub() BackgroundWorkerRestore_DoWork(sender, e))
+            Exit Sub
+        End If
         LoadProgressBar()
         RunFile = TextboxUPCToolsFolder.Text.TrimEnd("\") & "\" & "Tools" & "\" & "psexec.exe"
         Dim LogText As String = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss") & " " & ComboBoxPcToRestoreTo.Text.ToUpper & " Restore started " & vbCrLf
@@ -372,10 +378,11 @@ Partial Public Class UPCmain
             RestoreProcessStartInfo.FileName = RunFile
             If USMTToolStripMenuItem.Checked = True Then
                 ' psexec -h runs the launcher with an elevated token, and -e skips loading the
-                ' account's profile. The store folder is passed to the launcher as its argument.
-                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & TextBoxUPCStoreFolder.Text
+                ' account's profile. The store folder is passed to the launcher as its quoted
+                ' argument.
+                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
             Else
-                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & TextBoxUPCStoreFolder.Text
+                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
             End If
             RestoreProcessStartInfo.WorkingDirectory = ""
             RestoreProcessStartInfo.WindowStyle = ProcessWindowStyle.Hidden

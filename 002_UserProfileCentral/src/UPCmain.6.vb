@@ -134,10 +134,19 @@ Partial Public Class UPCmain
         ' has finished is the log file that TimerWaitForGetUsers polls for.
         BackgroundWorkerGetUsers.RunWorkerAsync()
         TimerWaitForGetUsers.Start()
+        If RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True Then
+            Impersonator.EndImpersonation()
+        End If
 
     End Sub
 
     Private Sub BackgroundWorkerGetUsers_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerGetUsers.DoWork
+        ' The work below reads and changes the form's controls and timers and shows messages, so
+        ' it runs on the form's thread.
+        If InvokeRequired Then
+            Invoke(Sub() BackgroundWorkerGetUsers_DoWork(sender, e))
+            Exit Sub
+        End If
         RunFile = TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\Tools\psexec.exe"
 
         'Run User reg -----
@@ -156,6 +165,8 @@ Partial Public Class UPCmain
             proc.WindowStyle = ProcessWindowStyle.Hidden
             Process.Start(proc)
         Catch ex As Exception
+            TimerWaitForGetUsers.Stop()
+            TimerWaitCount = 0
             ProgressForm.Hide()
             MsgBox("Running UPCGetusers failed: " & ex.Message)
             ButtonListUsers.Enabled = True
@@ -188,6 +199,7 @@ Partial Public Class UPCmain
         If TimerWaitCount > 99 Then
             TimerWaitForGetUsers.Stop()
             TimerWaitCount = 0
+            WaitOneMore = 0
             UnloadProgressBar()
             ' This ends every local process named psexec, including any that this run did not
             ' start.

@@ -114,19 +114,22 @@ Partial Public Class UPCmain
         If RadioRemoteCred2.Checked Or RadioRemoteCred3.Checked Then
             userImpersonator.BeginImpersonation()
         End If
-        SetInterFace()
-        ' Trailing backslashes are trimmed before the access check.
-        If GetFolderAccess(TextBoxUPCStoreFolder.Text.TrimEnd("\")) Then
-            NumberOfBackups = 0
-            GetBackupArchives()
-        Else
-            MsgBox("The user '" & TextBoxUsername.Text & "' does not have access to the 'Network User Profile Store root Folder', or the path is wrong" & vbNewLine & vbNewLine & "Remember to use UNC path!!")
-        End If
-        ' Uses the same condition as BeginImpersonation so it only ends an impersonation that was
-        ' started.
-        If RadioRemoteCred2.Checked Or RadioRemoteCred3.Checked Then
-            userImpersonator.EndImpersonation()
-        End If
+        Try
+            SetInterFace()
+            ' Trailing backslashes are trimmed before the access check.
+            If GetFolderAccess(TextBoxUPCStoreFolder.Text.TrimEnd("\")) Then
+                NumberOfBackups = 0
+                GetBackupArchives()
+            Else
+                MsgBox("The user '" & TextBoxUsername.Text & "' does not have access to the 'Network User Profile Store root Folder', or the path is wrong" & vbNewLine & vbNewLine & "Remember to use UNC path!!")
+            End If
+        Finally
+            ' Uses the same condition as BeginImpersonation so it only ends an impersonation that
+            ' was started, also when the check or the listing throws.
+            If RadioRemoteCred2.Checked Or RadioRemoteCred3.Checked Then
+                userImpersonator.EndImpersonation()
+            End If
+        End Try
     End Sub
 #End Region
 

@@ -76,7 +76,8 @@ Partial Public Class UPCmain
                             Dim myLogCheck As System.IO.StreamReader = New System.IO.StreamReader(BackUpRootfolder & "\USMTcheck.log")
                             ' After this loop EntryRaw holds the log's last line, and only that
                             ' line decides the status below. The detectedUser lines only set the
-                            ' two flags.
+                            ' two flags. An empty log leaves it empty, not at another run's line.
+                            EntryRaw = ""
                             Do While myLogCheck.Peek() <> -1
                                 EntryRaw = myLogCheck.ReadLine()
                                 'Responses to collect
@@ -268,7 +269,8 @@ Partial Public Class UPCmain
 
                             Dim myLogCheck As System.IO.StreamReader = New System.IO.StreamReader(BackUpRootfolder & "\USMTcheck.log")
                             ' Restores track no detected users, so only the last line of the log
-                            ' is kept.
+                            ' is kept, or none for an empty log.
+                            EntryRaw = ""
                             Do While myLogCheck.Peek() <> -1
                                 EntryRaw = myLogCheck.ReadLine()
                             Loop

@@ -323,7 +323,7 @@ Partial Public Class UPCmain
     ' only one XML at a time can be used, mutually exclusive
     ' to avoid having to include it in the custom config file (alphabetical order), cannot use MigUSER.xml and MigDOCS.xml simultaneously
     Private Sub CheckBoxMigUser_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxMigUser.CheckedChanged
-        If CheckBoxMigDocs.Checked Then
+        If CheckBoxMigDocs.Checked And CheckBoxMigUser.Checked Then
             CheckBoxMigUser.Checked = False
             MsgBox("To use the 'MigUser.xml' file, please deselect the 'MigDocs.xml")
             Exit Sub
@@ -355,7 +355,7 @@ Partial Public Class UPCmain
     ' only one XML at a time can be used, mutually exclusive
     ' to avoid having to include it in the custom config file (alphabetical order), cannot use MigUSER.xml and MigDOCS.xml simultaneously
     Private Sub CheckBoxMigDocs_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxMigDocs.CheckedChanged
-        If CheckBoxMigUser.Checked Then
+        If CheckBoxMigUser.Checked And CheckBoxMigDocs.Checked Then
             CheckBoxMigDocs.Checked = False
             MsgBox("To use a 'MigDocs.xml' file, running a more strict Doc handling, please deselect the 'MigUser.xml")
             Exit Sub
@@ -448,7 +448,7 @@ Partial Public Class UPCmain
         If CheckBoxEncrypt.Checked Then
             If TextBoxEncryptPassword.Text <> "" Then
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", "1")
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "Encryptpassword", TextBoxEncryptPassword.Text)
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "Encryptpassword", ProtectPassword(TextBoxEncryptPassword.Text))
             Else
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", "0")
             End If

@@ -11,7 +11,7 @@ Partial Public Class UPCmain
     ''' Win32 Sleep blocks the calling thread for the given number of milliseconds. Called on the UI
     ''' thread, it stops repainting, input and the Forms timers below until it returns.
     ''' </summary>
-    Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
+    Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
     ''' <summary>
     ''' String fields in this block start as Nothing, not as an empty string. Concatenation and
     ''' comparison with "" treat Nothing as empty, but member calls such as .Length or .Trim throw

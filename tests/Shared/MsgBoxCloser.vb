@@ -10,6 +10,8 @@ Public Class MsgBoxCloser
     Implements IDisposable
 
     Public ReadOnly Texts As New List(Of String)
+    ''' <summary>The texts of the boxes shown from another thread than the test's (the forms').</summary>
+    Public ReadOnly OffThread As New List(Of String)
     Public ReadOnly Answers As New Queue(Of DialogResult)
     Private WithEvents Ticker As New Timer With {.Interval = 20}
 
@@ -21,6 +23,7 @@ Public Class MsgBoxCloser
         For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
             If box.GetType().Name = "MessageBoxForm" AndAlso box.Visible AndAlso box.DialogResult = DialogResult.None Then
                 Texts.Add(CStr(Field(box, "msgbox_text")))
+                If box.InvokeRequired Then OffThread.Add(Texts.Last())
                 If Answers.Count > 0 Then
                     box.DialogResult = Answers.Dequeue()
                 Else

@@ -1,11 +1,11 @@
 ''' <summary>
 ''' Backup from the remote PCs PC5A (two profiles, 64-bit) and PC5B (no profiles) to the store
-''' \\srv5\share\UPCstore; NOPC5 is a name that does not resolve.
+''' \\srv5\share\UPC store (a folder name with a space); NOPC5 is a name that does not resolve.
 ''' </summary>
 Public Class BackupTests
     Inherits UpcTestBase
 
-    Private Const Store As String = "\\srv5\share\UPCstore"
+    Private Const Store As String = "\\srv5\share\UPC store"
     Private ReadOnly Today As String = Date.Today.ToString("yyyy-MM-dd")
 
     Public Sub New()
@@ -20,7 +20,7 @@ Public Class BackupTests
         Directory.CreateDirectory("/PC5A/c$/Windows/SysWOW64")
         Directory.CreateDirectory("/PC5B/c$/Users")
         Directory.CreateDirectory("/PC5B/c$/programdata")
-        Directory.CreateDirectory("/srv5/share/UPCstore")
+        Directory.CreateDirectory("/srv5/share/UPC store")
         ' The tools folder as FirstRun's Install leaves it, from the program's shipped folders.
         Dim shipped As String = AppDomain.CurrentDomain.BaseDirectory
         For Each shippedFile In Directory.GetFiles(shipped, "*", SearchOption.AllDirectories).Where(Function(f) f.Substring(shipped.Length).TrimStart("/"c).Contains("/"))
@@ -61,13 +61,15 @@ Public Class BackupTests
         Dim before As Integer = Boxes.Texts.Count
         Main.ButtonStartBackup.PerformClick()
         Assert.True(MsgBoxCloser.WaitFor(Function() Boxes.Texts.Skip(before).Any(Function(t) t.Contains(startedOrCanceled)), 40000), Boxes.All)
+        ' The start's messages come from the form's thread.
+        Assert.Empty(Boxes.OffThread)
         ' A started run ends when ScanState, started on the PC by USMTRun.cmd, ends its progress log.
         If startedOrCanceled = "has been started" Then Assert.True(MsgBoxCloser.WaitFor(Function() ProgressLog().Contains("errorCode"), 30000), ProgressLog())
         Return String.Join(vbLf, Boxes.Texts.Skip(before))
     End Function
 
     Private Function ProgressLog() As String
-        Dim log As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/USMTprog.log"
+        Dim log As String = "/srv5/share/UPC store/UPC-PC5A/" & Today & "/USMTprog.log"
         Return If(File.Exists(log), File.ReadAllText(log), "")
     End Function
 
@@ -95,7 +97,7 @@ Public Class BackupTests
         Assert.True(File.Exists(onPc & "MigApp.xml"))
         Assert.True(File.Exists(onPc & "UPCrunUSMT.exe"))
         Assert.True(File.Exists("/PC5A/c$/users/public/documents/UPCentral/USMTab/USMTafterburner.exe"))
-        Dim backup As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/"
+        Dim backup As String = "/srv5/share/UPC store/UPC-PC5A/" & Today & "/"
         Assert.Equal("CORP\alice", File.ReadAllText(backup & "USMTuserlist.txt").Trim())
         Assert.True(File.Exists(backup & "MigUser.xml"))
         Assert.Contains("PC5A Backup started", File.ReadAllText("c:/programdata/UPCentral/Backups.log"))
@@ -108,6 +110,8 @@ Public Class BackupTests
             Assert.Equal({"CORP/alice/NTUSER.DAT"}, archive.Entries.Select(Function(entry) entry.FullName))
         End Using
         Assert.Contains("CORP\alice", File.ReadAllText(backup & "USMTscan.log"))
+        ' UPCrunUSMT got the store's path whole.
+        Assert.Equal("ScanState running", File.ReadAllText(backup & "Progress.log"))
         ' The monitor's next pass records the finished backup.
         Main.Monitorrunning()
         Assert.Equal({"PC5A - USMT Backup completed Succesfully."}, Main.ListBoxBackupStatus.Items.Cast(Of String)())
@@ -126,7 +130,7 @@ Public Class BackupTests
         Assert.All(Boxes.Texts, Sub(t) Assert.Matches("^The PC 'NOPC5' (Does not answer|failed) a ping request$", t))
         Assert.NotEqual(Drawing.Color.Green, Main.ButtonCheckBackupPCavailability.ForeColor)
         Assert.True(Main.ButtonListUsers.Enabled)
-        Assert.False(Directory.Exists("/srv5/share/UPCstore/UPC-NOPC5"))
+        Assert.False(Directory.Exists("/srv5/share/UPC store/UPC-NOPC5"))
     End Sub
 
     <Fact>
@@ -188,17 +192,21 @@ Public Class BackupTests
         Next
         Assert.StartsWith("Do not use 'MigUser.xml', 'MigUser_Including_Downloads.xml'", Boxes.Texts(0))
         Assert.StartsWith("Do not use 'MigApp.xml' and the Beta 'MigAppO2019.xml'", Boxes.Texts(1))
+        ' Encryption without a key is dropped, though the remote credentials' password is filled.
+        Main.CheckBoxEncrypt.Checked = True
         Main.ComboBoxEncryptedfiles.SelectedItem = "/efs:copyraw"
         Assert.EndsWith(" /efs:copyraw", Main.TextBoxUSMTCommandLine.Text)
+        Assert.DoesNotContain("/encrypt", Main.TextBoxUSMTCommandLine.Text)
+        Assert.False(Main.CheckBoxEncrypt.Checked)
         Main.CheckBoxVHDbackup.Checked = True
         Assert.StartsWith("Checking the 'Create full VHD disk backup'", Boxes.Texts(2))
         StartBackup("has been started")
         Dim script As String = File.ReadAllText("/PC5A/c$/programdata/UPCentral/USMT_v10/USMTRun.cmd")
         Assert.Contains("Net use T: ""\\srv5\share""", script)
-        Assert.Contains("disk2vhd64 -accepteula s: c: -h ""T:\UPCstore\UPC-PC5A\" & Today & "\C_VHDbackup.vhd""", script)
-        Assert.EndsWith("echo ended > " & Store & "\UPC-PC5A\" & Today & "\VHDended.log", script)
+        Assert.Contains("disk2vhd64 -accepteula s: c: -h ""T:\UPC store\UPC-PC5A\" & Today & "\C_VHDbackup.vhd""", script)
+        Assert.EndsWith("echo ended > """ & Store & "\UPC-PC5A\" & Today & "\VHDended.log""", script)
         Assert.True(File.Exists("/PC5A/c$/programdata/UPCentral/disk2vhd64.exe"))
-        Dim backup As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/"
+        Dim backup As String = "/srv5/share/UPC store/UPC-PC5A/" & Today & "/"
         Assert.False(File.Exists(backup & "USMTuserlist.txt"))
         ' The image runs on the PC beside ScanState, onto the store's share mapped as T:.
         Assert.True(MsgBoxCloser.WaitFor(Function() File.Exists(backup & "VHDended.log"), 30000))
@@ -214,7 +222,7 @@ Public Class BackupTests
         Main.TextBoxUPCStoreFolder.Text = "\\srv5\share\Missing"
         Assert.Contains("does not have write access to the 'Network User Profile Store root Folder'", StartBackup("write access"))
         Main.TextBoxUPCStoreFolder.Text = Store
-        Dim mig As String = "/srv5/share/UPCstore/UPC-PC5A/" & Today & "/USMT/USMT.mig"
+        Dim mig As String = "/srv5/share/UPC store/UPC-PC5A/" & Today & "/USMT/USMT.mig"
         Directory.CreateDirectory(Path.GetDirectoryName(mig))
         File.WriteAllText(mig, "")
         Boxes.Answers.Enqueue(DialogResult.No)
@@ -223,6 +231,6 @@ Public Class BackupTests
         Assert.True(Main.ButtonStartBackup.Enabled)
         StartBackup("has been started")
         Assert.NotEqual(0, New FileInfo(mig).Length)
-        Assert.True(File.Exists("/srv5/share/UPCstore/UPC-PC5A/" & Today & "/MigApp.xml"))
+        Assert.True(File.Exists("/srv5/share/UPC store/UPC-PC5A/" & Today & "/MigApp.xml"))
     End Sub
 End Class

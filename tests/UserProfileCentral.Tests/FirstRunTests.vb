@@ -54,6 +54,26 @@ Public Class FirstRunTests
     End Sub
 
     <Fact>
+    Public Sub AFailedCopyStopsTheInstallWithOneMessageAndOffersCancel()
+        StartMain()
+        Dim first = ShownFirstRun()
+        SetField(first, "serialOK", True)
+        SetField(first, "linkClicked", True)
+        first.enableInstallButton()
+        ' A file stands where the tools folder would be made.
+        Directory.CreateDirectory("c:")
+        File.WriteAllText("c:/Blocked", "")
+        first.TextBoxToolsPath.Text = "C:\Blocked"
+        first.TimerInstall.Interval = 50
+        first.ButtonInstall.PerformClick()
+        Assert.True(MsgBoxCloser.WaitFor(Function() Boxes.Texts.Count > 0))
+        MsgBoxCloser.WaitFor(Function() False, 1000)
+        Assert.Equal({"Error occurred while copying tools to the selected Tools folder 'C:\Blocked'"}, Boxes.Texts)
+        Assert.False(first.TimerInstall.Enabled)
+        Assert.True(first.ButtonCancel.Enabled And first.ButtonInstall.Enabled And first.TextBoxToolsPath.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub CancelClosesTheProgram()
         StartMain()
         Dim mainWindow = Main

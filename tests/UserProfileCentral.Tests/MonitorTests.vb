@@ -95,6 +95,29 @@ Public Class MonitorTests
     End Sub
 
     <Fact>
+    Public Sub AnEmptyLogTakesNoResultFromTheRunBeforeIt()
+        ' PC6C's backup and PC6D's restore have just started: their USMT logs are still empty.
+        Dim emptyBackup As String = "/srv6/share/UPCstore/UPC-PC6C/" & Today
+        Dim emptyRestore As String = "/srv6/share/UPCstore/UPC-PC6D/" & Today & "/restored"
+        Directory.CreateDirectory(emptyBackup)
+        Directory.CreateDirectory(emptyRestore)
+        Logs(emptyBackup, "USMTprog.log", "")
+        Logs(emptyRestore, "USMTprog.log", "")
+        Logs(Backup, "USMTprog.log", "PC6A, detectedUser, CORP\alice, includedInMigration, Yes" & vbCrLf & "PC6A, errorCode, 0, numberOfIgnoredErrors, 0")
+        Logs(Restore, "USMTprog.log", "PC6B, errorCode, 0, numberOfIgnoredErrors, 0")
+        StartMain()
+        ' Each finished run is watched just before the one that has just started.
+        Main.ListBoxBackups.Items.Clear()
+        Main.ListBoxBackups.Items.AddRange({"PC6A ", "PC6C "})
+        Main.ListBoxRestores.Items.Clear()
+        Main.ListBoxRestores.Items.AddRange({"PC6B ", "PC6D "})
+        Assert.Equal("PC6A - USMT Backup completed Succesfully. || PC6B - Restore completed Succesfully", Tick())
+        Assert.False(File.Exists(emptyBackup & "/Success.log") Or File.Exists(emptyRestore & "/Success.log"))
+        Assert.DoesNotContain("PC6C", ReadLog("Backups.log"))
+        Assert.DoesNotContain("PC6D", ReadLog("Restores.log"))
+    End Sub
+
+    <Fact>
     Public Sub DoubleClickCopiesTheLogAndTheClearButtonsDropFailedAndSuccessfulRuns()
         Logs(Backup, "Progress.log", "ScanState running", "Error.log", "cmd.exe was not found", "USMTscan.log", "scan log of PC6A")
         Logs(Restore, "USMTprog.log", "PC6B, errorCode, 0, numberOfIgnoredErrors, 0")

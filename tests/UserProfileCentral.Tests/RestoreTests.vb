@@ -104,6 +104,7 @@ Public Class RestoreTests
         Assert.True(MsgBoxCloser.WaitFor(Function() Boxes.All.Contains("has been started."), 30000), Boxes.All)
         Assert.Contains("The User Profile 'alice' already exists on the Target PC.", Boxes.All)
         Assert.Equal("Restore of users to 'PC5R1' has been started.", Boxes.Texts.Last())
+        Assert.Empty(Boxes.OffThread)
         Dim usmt = "/PC5R1/c$/programdata/UPCentral/USMT_v10/"
         Assert.True(File.Exists(usmt & "UPCrunUSMT.exe"))
         Assert.True(File.Exists(usmt & "MigDocs.xml"))

@@ -48,6 +48,14 @@ Public Class SettingsTests
         Assert.DoesNotContain("\\srv6\share\UPCstore2", Main.ComboBoxUPCStoreFolder.Items.Cast(Of String)())
     End Sub
 
+    ''' <summary>The tools folder's USMT XMLs, from the program's shipped folder.</summary>
+    Private Sub CopyUsmt()
+        Directory.CreateDirectory(Tools & "/USMT_x64_v10")
+        For Each xmlFile In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "USMT_x64_v10"))
+            File.Copy(xmlFile, Tools & "/USMT_x64_v10/" & Path.GetFileName(xmlFile))
+        Next
+    End Sub
+
     ''' <summary>A click on an item of a check-on-click list: its check flips, then it is selected.</summary>
     Private Shared Sub ClickItem(list As CheckedListBox, name As String)
         Dim i = list.Items.IndexOf(name)
@@ -61,10 +69,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub AdvancedUsmtSettingsKeepClashRulesSaveResetReloadAndClose()
-        Directory.CreateDirectory(Tools & "/USMT_x64_v10")
-        For Each xmlFile In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "USMT_x64_v10"))
-            File.Copy(xmlFile, Tools & "/USMT_x64_v10/" & Path.GetFileName(xmlFile))
-        Next
+        CopyUsmt()
         StartMain()
         PassLicence()
         Main.ShowToolStripMenuItem.PerformClick()
@@ -88,7 +93,10 @@ Public Class SettingsTests
         Main.TextBoxPassword.Text = "Secret1"
         Main.ButtonSaveUPCUSMTsettings.PerformClick()
         Assert.Equal("EXCLUDESYSTEMFOLDERS.XML MIGAPP.XML MIGUSER.XML", String.Join(" ", CStr(Registry.GetValue(Key, "CheckedXMLfiles", "")).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(x) x)))
-        Assert.Equal({"0", "0", "1", "1", "Key6", "/efs:skip"}, {"CheckBoxContinueOnErrors", "CheckBoxIgnoreNetworkDrives", "CheckBoxFullVHD", "CheckBoxEncrypt", "Encryptpassword", "ComboBoxEncryptedfilesDefault"}.Select(Function(n) CStr(Registry.GetValue(Key, n, ""))))
+        Assert.Equal({"0", "0", "1", "1", "/efs:skip"}, {"CheckBoxContinueOnErrors", "CheckBoxIgnoreNetworkDrives", "CheckBoxFullVHD", "CheckBoxEncrypt", "ComboBoxEncryptedfilesDefault"}.Select(Function(n) CStr(Registry.GetValue(Key, n, ""))))
+        ' The encryption password is stored protected and loaded back as it was typed.
+        Assert.DoesNotContain("Key6", CStr(Registry.GetValue(Key, "Encryptpassword", "")))
+        Assert.Equal("Key6", Main.TextBoxEncryptPassword.Text)
         Assert.Equal("EXCLUDESYSTEMFOLDERS.XML MIGAPP.XML MIGUSER.XML", Checked(Main.CheckedListBoxXML))
         Assert.Equal("/efs:skip", Main.ComboBoxEncryptedfiles.SelectedItem)
         Assert.False(Main.GroupBoxGroupMigrationDefaults.Visible)
@@ -108,6 +116,22 @@ Public Class SettingsTests
         Main.ButtonUSMTdefaultCancel.PerformClick()
         Assert.False(Main.GroupBoxGroupMigrationDefaults.Visible)
         Assert.True(Main.GroupBoxSelectPC.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutSavedXmlFilesTheDefaultPairIsCheckedAndAReloadNeedsTheUsmtFolder()
+        CopyUsmt()
+        Registry.CurrentUser.OpenSubKey("SOFTWARE\UPcentral", True).DeleteValue("CheckedXMLfiles")
+        StartMain()
+        Assert.DoesNotContain("Error loading USMT settings", Boxes.All)
+        Assert.Equal("MIGAPP.XML MIGUSER.XML", Checked(Main.CheckedListBoxXML))
+        Assert.True(Main.CheckBoxContinueOnErrors.Checked)
+        Main.TextboxUPCToolsFolder.Text = "c:\NoTools"
+        Main.ShowToolStripMenuItem.PerformClick()
+        Main.ButtonReloadXMLfiles.PerformClick()
+        Assert.Equal(2, Boxes.Texts.Where(Function(t) t.StartsWith("The USMT folder")).Count())
+        Assert.Contains("The USMT folder 'c:\NoTools\USMT_x64_v10\' was not found.", Boxes.All)
+        Assert.Equal("MIGAPP.XML MIGUSER.XML", Checked(Main.CheckedListBoxXMLdefault))
     End Sub
 
     <Fact>
