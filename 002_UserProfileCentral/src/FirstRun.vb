@@ -94,7 +94,7 @@ Public Class FirstRun
             Me.TimerInstall.Stop()
             timerCount = 0
             MsgBox("Error occurred while copying tools to the selected Tools folder '" & TextBoxToolsPath.Text & "'")
-            ButtonInstall.Enabled = True
+            enableInstallButton()
             ButtonCancel.Enabled = True
             TextBoxToolsPath.Enabled = True
         End Try

@@ -49,7 +49,7 @@ Partial Public Class UPCmain
         'Run as the choosen user ---------------
         Impersonator = New Impersonator(Domain & "\" & TextBoxUsername.Text, TextBoxPassword.Text)
         ' Only options 2 and 3 impersonate. Option 1 runs as the logged-on user. Every early exit
-        ' below ends impersonation under the same condition.
+        ' below, the last one too, ends impersonation under the same condition.
         If RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True Then
             Impersonator.BeginImpersonation()
         End If
