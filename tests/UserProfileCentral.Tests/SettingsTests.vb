@@ -89,8 +89,6 @@ Public Class SettingsTests
         Main.CheckBoxEncrypt.Checked = True
         Main.TextBoxEncryptPassword.Text = "Key6"
         Main.ComboBoxEncryptedfilesDefault.SelectedItem = "/efs:skip"
-        ' Encryption is kept only while remote credentials are entered.
-        Main.TextBoxPassword.Text = "Secret1"
         Main.ButtonSaveUPCUSMTsettings.PerformClick()
         Assert.Equal("EXCLUDESYSTEMFOLDERS.XML MIGAPP.XML MIGUSER.XML", String.Join(" ", CStr(Registry.GetValue(Key, "CheckedXMLfiles", "")).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(x) x)))
         Assert.Equal({"0", "0", "1", "1", "/efs:skip"}, {"CheckBoxContinueOnErrors", "CheckBoxIgnoreNetworkDrives", "CheckBoxFullVHD", "CheckBoxEncrypt", "ComboBoxEncryptedfilesDefault"}.Select(Function(n) CStr(Registry.GetValue(Key, n, ""))))
