@@ -83,7 +83,7 @@ Public Class Form1
     Private Sub CheckedListBoxBackups_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CheckedListBoxBackups.SelectedIndexChanged
 
         If CheckedListBoxBackups.CheckedItems.Count > 0 Then
-            Dim oldfile As String = ""
+            Dim flaggedItem As String = ""
             Dim item As Object
 
 
@@ -98,21 +98,21 @@ Public Class Form1
                         ' the app was never started.
                         If Not linestring(0).Trim = "Legacy Sticky Notes" And Not My.Computer.FileSystem.FileExists(Environ("LOCALAPPDATA") & linestring(2).Trim) Then
                             MsgBox("Please start AND close " & vbCrLf & "'" & linestring(1).Trim & "'" & vbCrLf & "Or Install from 'Microsoft Store' if not installed," & vbCrLf & "before attempting to restore settings.")
-                            oldfile = linestring(0).Trim
+                            flaggedItem = linestring(0).Trim
                         ElseIf linestring(0).Trim = "Legacy Sticky Notes" And My.Computer.FileSystem.FileExists(Environ("LOCALAPPDATA") & linestring(2).Trim) Then
                             MsgBox("'" & linestring(1).Trim & "' has already been started and will therefore NOT import old Sticky Notes" & vbCrLf & vbCrLf & "Please CLOSE Sticky Notes if open and Reset: " & vbCrLf & vbCrLf & "Right-click 'Windows Start' and select  'Apps & Features' > Sticky Notes > Advanced Options > Reset" & vbCrLf & vbCrLf & "and reset Sticky Notes." & vbCrLf & "Then restore old Sticky Notes :-)")
-                            oldfile = linestring(0).Trim
+                            flaggedItem = linestring(0).Trim
                         End If
                     End If
 
                 Next
             Next
 
-            ' Only the last flagged name is kept in oldfile.
-            If Not oldfile = "" Then
+            ' Only the last flagged name is kept in flaggedItem.
+            If Not flaggedItem = "" Then
                 For i = 0 To CheckedListBoxBackups.Items.Count - 1
                     ' Only the item of that name is unchecked.
-                    If (CheckedListBoxBackups.Items(i).ToString.Trim = oldfile) Then
+                    If (CheckedListBoxBackups.Items(i).ToString.Trim = flaggedItem) Then
                         CheckedListBoxBackups.SetItemChecked(i, False)
                     End If
                 Next

@@ -45,9 +45,9 @@ Partial Public Class UPCmain
                 ' argument that UPCrunUSMT.exe receives, quoted and without a trailing backslash
                 ' that would escape the closing quote. The USMT menu selects the copy under
                 ' USMT_v10.
-                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
+                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & Quote & Domain & "\" & TextBoxUsername.Text & Quote & " -p " & Quote & TextBoxPassword.Text & Quote & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & Quote & TextBoxUPCStoreFolder.Text.TrimEnd("\") & Quote
             Else
-                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
+                ProcessStartInfo.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & Quote & Domain & "\" & TextBoxUsername.Text & Quote & " -p " & Quote & TextBoxPassword.Text & Quote & " c:\programdata\UPCentral\UPCrunUSMT.exe " & Quote & TextBoxUPCStoreFolder.Text.TrimEnd("\") & Quote
             End If
             ProcessStartInfo.WorkingDirectory = ""
             ProcessStartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -161,7 +161,7 @@ Partial Public Class UPCmain
 
                 If compdirInfo.Name.StartsWith(("UPC-")) = True Then
 
-                    CheckUPCfolderContainsBacup(compdirInfo.Name)
+                    CheckUPCfolderContainsBackup(compdirInfo.Name)
 
                 End If
 
@@ -179,7 +179,7 @@ Partial Public Class UPCmain
 
     End Sub
 
-    Private Sub CheckUPCfolderContainsBacup(dirInfoName As String)
+    Private Sub CheckUPCfolderContainsBackup(dirInfoName As String)
 
         Dim BackupPresent As Boolean = False
 
@@ -365,7 +365,7 @@ Partial Public Class UPCmain
                     If My.Computer.FileSystem.FileExists(TextBoxUPCStoreFolder.Text.TrimEnd(("\")) & "\" & "MigrationManager" & "\" & UsedTranXitionXML) Then
                         ' FindStringExact returns -1 when the name is not in the combo list, which
                         ' clears the selection.
-                        ComboBoxTransxitionXMLs.SelectedIndex = ComboBoxTransxitionXMLs.FindStringExact(UsedTranXitionXML)
+                        ComboBoxTranxitionXMLs.SelectedIndex = ComboBoxTranxitionXMLs.FindStringExact(UsedTranXitionXML)
                     Else
                         MsgBox(UsedTranXitionXML & ", used for this extraction, is missing!!" & vbCrLf & vbCrLf & "Please replace it in the folder:" & vbCrLf & TextBoxUPCStoreFolder.Text.TrimEnd(("\")) & "\" & "MigrationManager" & "\", , "config XML file missing!")
 

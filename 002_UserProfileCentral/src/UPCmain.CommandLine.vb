@@ -131,14 +131,14 @@ Partial Public Class UPCmain
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedUserSettings", Selecteduser)
     End Sub
 
-    Private Sub ComboBoxTransxitionXMLs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxTransxitionXMLs.SelectedIndexChanged
+    Private Sub ComboBoxTranxitionXMLs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxTranxitionXMLs.SelectedIndexChanged
         BuildUSMTCommandLine()
         ' The command line is rebuilt even for a non-XML entry; only .XML entries are saved as the
         ' default.
-        If ComboBoxTransxitionXMLs.SelectedItem.ToString.ToUpper.Contains(".XML") Then
+        If ComboBoxTranxitionXMLs.SelectedItem.ToString.ToUpper.Contains(".XML") Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral",
                                           "XMLdefaultSelected",
-                                          ComboBoxTransxitionXMLs.SelectedItem.ToString)
+                                          ComboBoxTranxitionXMLs.SelectedItem.ToString)
 
         End If
     End Sub
@@ -168,7 +168,7 @@ Partial Public Class UPCmain
         Dim UserCommandline As String = ""
         Dim IncludeUser, selecteduser, scaninject, addandMD, addandUsXML, ConfigXML, addandCU, addandLAE, MD, CU As String
         Dim addandEncryptpwd, addandEncrypt, addandLogXML, addandProgXML, addandListXML, logscan, BackupMainFolder, RestoreMainFolder, dirFullPath, AddAutoExtractInject As String
-        Dim bUnloadedMappedDrive As Boolean = False
+        Dim Impersonated As Boolean = False
         TranXitionCommandline = ""
         ' Together with the /ui: entries below, this excludes every user except the checked ones.
         ' The /AllUsers path replaces it with a space.
@@ -225,8 +225,8 @@ Partial Public Class UPCmain
                         ' exactly one user is checked.
                         selecteduser = FoundUser.ToString.Substring(InStr(1, FoundUser.ToString, ")") + 1)
                     Else
-                        IncludeUser = IncludeUser + "/ui:" + dp + FoundUser.ToString + dp + " "
-                        UserCommandline = UserCommandline + dp + FoundUser.ToString + dp + " "
+                        IncludeUser = IncludeUser + "/ui:" + Quote + FoundUser.ToString + Quote + " "
+                        UserCommandline = UserCommandline + Quote + FoundUser.ToString + Quote + " "
                         selecteduser = FoundUser.ToString
                     End If
                 Next
@@ -241,9 +241,9 @@ Partial Public Class UPCmain
             ElseIf RadioButtonBackup.Checked = True Then 'Backup
                 ' The key is wrapped in double quotes so a password with spaces stays one
                 ' argument.
-                addandEncrypt = "/encrypt /key:" & Chr(34) & TextBoxEncryptPassword.Text & Chr(34) + " "
+                addandEncrypt = "/encrypt /key:" & Quote & TextBoxEncryptPassword.Text & Quote + " "
             ElseIf RadioButtonRestore.Checked = True Then 'Restore
-                addandEncrypt = "/decrypt /key:" & Chr(34) & TextBoxEncryptPassword.Text & Chr(34) + " "
+                addandEncrypt = "/decrypt /key:" & Quote & TextBoxEncryptPassword.Text & Quote + " "
             End If
         Else
             addandEncrypt = ""
@@ -282,16 +282,16 @@ Partial Public Class UPCmain
                 For Each strXML In CheckedListBoxXML.CheckedItems
 
                     If strXML.ToString.ToUpper = "CONFIG.XML" Then
-                        ConfigXML = "/config:" & Chr(34) & "Config.xml" & Chr(34) & " "
+                        ConfigXML = "/config:" & Quote & "Config.xml" & Quote & " "
                     End If
 
                     If strXML.ToString.ToUpper <> "CONFIG.XML" Then
-                        addandUsXML = addandUsXML + "/i:" & Chr(34) & strXML.ToString & Chr(34) + " " 'Migrate user's files and settings
+                        addandUsXML = addandUsXML + "/i:" & Quote & strXML.ToString & Quote + " " 'Migrate user's files and settings
                     End If
 
                 Next
 
-                addandListXML = "/listfiles:" & Chr(34) + BackupMainFolder + "\FilesList.log" & Chr(34) + " "
+                addandListXML = "/listfiles:" & Quote + BackupMainFolder + "\FilesList.log" & Quote + " "
 
                 ' /vsc and /o are set in every backup branch; the two checkboxes only add /c and
                 ' /localonly.
@@ -312,8 +312,8 @@ Partial Public Class UPCmain
             End If
             ' This progress log is the file MakeUsersListfromLog later reads to list the users
             ' found in the backup.
-            addandProgXML = "/progress:" + Chr(34) & BackupMainFolder & "\USMTprog.log" & Chr(34) & " "
-            addandLogXML = "/l:" & Chr(34) + BackupMainFolder + logscan + Chr(34) + " " 'Modifies the name or location of the log file.
+            addandProgXML = "/progress:" + Quote & BackupMainFolder & "\USMTprog.log" & Quote & " "
+            addandLogXML = "/l:" & Quote + BackupMainFolder + logscan + Quote + " " 'Modifies the name or location of the log file.
         End If ' backups
         If RadioButtonRestore.Checked = True Then
             AddAutoExtractInject = " /AUTOINJECT"
@@ -324,7 +324,7 @@ Partial Public Class UPCmain
 
             If (RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True) Then
                 Cred.BeginImpersonation()
-                bUnloadedMappedDrive = True
+                Impersonated = True
             End If
             ' Restore reads from the backed-up PC's folder and the chosen backup set, but writes
             ' its logs under the target PC's folder with a \restored suffix.
@@ -345,7 +345,7 @@ Partial Public Class UPCmain
                             CheckBoxCU.Checked = False
                             TextBoxCU.Text = ""
                         Else
-                            CU = "/MU:" & dp & selecteduser & dp & ":" & dp + TextBoxMD.Text + "\" & TextBoxCU.Text & dp + " "
+                            CU = "/MU:" & Quote & selecteduser & Quote & ":" & Quote + TextBoxMD.Text + "\" & TextBoxCU.Text & Quote + " "
                             '/MU: <OldUser>:NewDomain\<NewUser>
                         End If
                     End If
@@ -392,15 +392,15 @@ Partial Public Class UPCmain
                     'Config.XML can only be used with backup
                     'Win10.xml can only be used in Win10
                     If strXML.ToString.ToUpper <> "CONFIG.XML" And strXML.ToString.ToUpper <> "WIN10.XML" Then
-                        addandUsXML = addandUsXML + "/i:" & Chr(34) & strXML.ToString & Chr(34) + " " 'Migrate user's files and settings
+                        addandUsXML = addandUsXML + "/i:" & Quote & strXML.ToString & Quote + " " 'Migrate user's files and settings
                     End If
                     If strXML.ToString.ToUpper = "CONFIG.XML" Then
-                        ConfigXML = "/config:" & Chr(34) & "Config.xml" & Chr(34) & " "
+                        ConfigXML = "/config:" & Quote & "Config.xml" & Quote & " "
                     End If
                     'Win10.xml can only be used in Win10
 
                     If strXML.ToString.ToUpper = "WIN10.XML" And WindowsVer.Contains("10") Then
-                        addandUsXML = addandUsXML + "/i:" & Chr(34) & strXML.ToString & Chr(34) + " " 'Migrate user's files and settings
+                        addandUsXML = addandUsXML + "/i:" & Quote & strXML.ToString & Quote + " " 'Migrate user's files and settings
                     End If
                 Next
 
@@ -415,23 +415,23 @@ Partial Public Class UPCmain
                 Else
                     addandMD = " "
                 End If
-                addandProgXML = "/progress:" + Chr(34) & RestoreMainFolder & "\USMTprog.log" & Chr(34) & " "
-                addandLogXML = "/l:" & Chr(34) + RestoreMainFolder + logscan + Chr(34) + " " 'Modifies the name or location of the log file.
+                addandProgXML = "/progress:" + Quote & RestoreMainFolder & "\USMTprog.log" & Quote & " "
+                addandLogXML = "/l:" & Quote + RestoreMainFolder + logscan + Quote + " " 'Modifies the name or location of the log file.
             End If
-            If (RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True) And bUnloadedMappedDrive = True Then
+            If (RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True) And Impersonated = True Then
                 Cred.EndImpersonation()
             End If
         End If
         If CheckedListBoxUsers.CheckedItems.Count > 0 Then
             ' The argument order is fixed; empty pieces add nothing.
-            USMTcommandline = scaninject + dp + BackupMainFolder + dp + " " + addandUsXML + ConfigXML + addandCU + addandLAE + addandEncrypt + addandProgXML + addandLogXML + addandListXML + addandMD + MD + CU + dirFullPath + IncludeUser + addandEncryptpwd
+            USMTcommandline = scaninject + Quote + BackupMainFolder + Quote + " " + addandUsXML + ConfigXML + addandCU + addandLAE + addandEncrypt + addandProgXML + addandLogXML + addandListXML + addandMD + MD + CU + dirFullPath + IncludeUser + addandEncryptpwd
 
             DestPath = "c:\programdata\UPCentral\MigrationManager\"
 
             If TransToolStripMenuItem.Checked = True Then
                 ' Start /WAIT makes the command prompt wait for MigrationManager.exe to exit. MD
                 ' is appended for the /Domain mapping.
-                TranXitionCommandline = "Start /WAIT " + DestPath + "MigrationManager.exe" + AddAutoExtractInject + " /config " + DestPath & ComboBoxTransxitionXMLs.SelectedItem & " /DATASTORE " & dp & BackupMainFolder & dp & " " & UserCommandline & MD
+                TranXitionCommandline = "Start /WAIT " + DestPath + "MigrationManager.exe" + AddAutoExtractInject + " /config " + DestPath & ComboBoxTranxitionXMLs.SelectedItem & " /DATASTORE " & Quote & BackupMainFolder & Quote & " " & UserCommandline & MD
                 TextBoxUSMTCommandLine.Text = TranXitionCommandline
             Else
                 TextBoxUSMTCommandLine.Text = USMTcommandline

@@ -49,7 +49,7 @@ Partial Class UPCmain
         Me.ButtonShowRestoreXMLs = New System.Windows.Forms.Button()
         Me.ButtonStartRestore = New System.Windows.Forms.Button()
         Me.GroupConfigurationXmls = New System.Windows.Forms.GroupBox()
-        Me.ComboBoxTransxitionXMLs = New System.Windows.Forms.ComboBox()
+        Me.ComboBoxTranxitionXMLs = New System.Windows.Forms.ComboBox()
         Me.GroupMigrationXML = New System.Windows.Forms.GroupBox()
         Me.CheckedListBoxXML = New System.Windows.Forms.CheckedListBox()
         Me.CheckBoxMigApp = New System.Windows.Forms.CheckBox()
@@ -147,7 +147,7 @@ Partial Class UPCmain
         Me.TimerWaitForStartBackup = New System.Windows.Forms.Timer(Me.components)
         Me.TimerWaitForStartRestore = New System.Windows.Forms.Timer(Me.components)
         Me.TimerMonitorRunning = New System.Windows.Forms.Timer(Me.components)
-        Me.TimerMontorblink = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerMonitorBlink = New System.Windows.Forms.Timer(Me.components)
         Me.FolderBrowserDialog1 = New System.Windows.Forms.FolderBrowserDialog()
         Me.BackgroundWorkerGetUsers = New System.ComponentModel.BackgroundWorker()
         Me.BackgroundWorkerStartBackup = New System.ComponentModel.BackgroundWorker()
@@ -612,7 +612,7 @@ Partial Class UPCmain
         '
         'GroupConfigurationXmls
         '
-        Me.GroupConfigurationXmls.Controls.Add(Me.ComboBoxTransxitionXMLs)
+        Me.GroupConfigurationXmls.Controls.Add(Me.ComboBoxTranxitionXMLs)
         Me.GroupConfigurationXmls.Location = New System.Drawing.Point(332, 316)
         Me.GroupConfigurationXmls.Name = "GroupConfigurationXmls"
         Me.GroupConfigurationXmls.Size = New System.Drawing.Size(340, 50)
@@ -621,14 +621,14 @@ Partial Class UPCmain
         Me.GroupConfigurationXmls.Text = "Tranxition configuration XML"
         Me.GroupConfigurationXmls.Visible = False
         '
-        'ComboBoxTransxitionXMLs
+        'ComboBoxTranxitionXMLs
         '
-        Me.ComboBoxTransxitionXMLs.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboBoxTransxitionXMLs.FormattingEnabled = True
-        Me.ComboBoxTransxitionXMLs.Location = New System.Drawing.Point(6, 19)
-        Me.ComboBoxTransxitionXMLs.Name = "ComboBoxTransxitionXMLs"
-        Me.ComboBoxTransxitionXMLs.Size = New System.Drawing.Size(328, 21)
-        Me.ComboBoxTransxitionXMLs.TabIndex = 0
+        Me.ComboBoxTranxitionXMLs.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboBoxTranxitionXMLs.FormattingEnabled = True
+        Me.ComboBoxTranxitionXMLs.Location = New System.Drawing.Point(6, 19)
+        Me.ComboBoxTranxitionXMLs.Name = "ComboBoxTranxitionXMLs"
+        Me.ComboBoxTranxitionXMLs.Size = New System.Drawing.Size(328, 21)
+        Me.ComboBoxTranxitionXMLs.TabIndex = 0
         '
         'GroupMigrationXML
         '
@@ -1471,9 +1471,9 @@ Partial Class UPCmain
         '
         Me.TimerMonitorRunning.Interval = 10000
         '
-        'TimerMontorblink
+        'TimerMonitorBlink
         '
-        Me.TimerMontorblink.Interval = 500
+        Me.TimerMonitorBlink.Interval = 500
         '
         'BackgroundWorkerGetUsers
         '
@@ -1701,10 +1701,10 @@ Partial Class UPCmain
     Friend WithEvents TransToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents USMTToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents GroupConfigurationXmls As GroupBox
-    Friend WithEvents ComboBoxTransxitionXMLs As ComboBox
+    Friend WithEvents ComboBoxTranxitionXMLs As ComboBox
     Friend WithEvents PictureBoxTranxition As PictureBox
     Friend WithEvents LabelTranxition As Label
-    Friend WithEvents TimerMontorblink As Timer
+    Friend WithEvents TimerMonitorBlink As Timer
     Friend WithEvents ButtonSelectedUserDefaults As Button
     Friend WithEvents AboutToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents LabelCheckRunning As Label

@@ -29,9 +29,9 @@ Partial Public Class UPCmain
 
                 Dim dir As System.IO.DirectoryInfo _
                        = My.Computer.FileSystem.GetDirectoryInfo(TextBoxUPCStoreFolder.Text.TrimEnd("\"c) & "\MigrationManager\")
-                ComboBoxTransxitionXMLs.Items.Clear()
+                ComboBoxTranxitionXMLs.Items.Clear()
                 For Each fi As System.IO.FileInfo In dir.GetFiles("*.xml")
-                    ComboBoxTransxitionXMLs.Items.Add(fi.Name)
+                    ComboBoxTranxitionXMLs.Items.Add(fi.Name)
                     ' The name is compared in upper case so any casing of Configuration.xml
                     ' counts.
                     If fi.Name.ToUpper = "CONFIGURATION.XML" Then ConfigurationXMLfound = True
@@ -44,10 +44,10 @@ Partial Public Class UPCmain
                     If XMLdefault.ToUpper.Contains(".XML") Then
                         ' FindString matches the first item starting with the text, ignoring case.
                         ' When nothing matches it returns -1, which leaves no selection.
-                        ComboBoxTransxitionXMLs.SelectedIndex = ComboBoxTransxitionXMLs.FindString(XMLdefault)
+                        ComboBoxTranxitionXMLs.SelectedIndex = ComboBoxTranxitionXMLs.FindString(XMLdefault)
                     Else
                         'use Configuration.xml
-                        ComboBoxTransxitionXMLs.SelectedIndex = ComboBoxTransxitionXMLs.FindString("Configuration.xml")
+                        ComboBoxTranxitionXMLs.SelectedIndex = ComboBoxTranxitionXMLs.FindString("Configuration.xml")
                     End If
 
                 End If
@@ -55,7 +55,7 @@ Partial Public Class UPCmain
             End If
 
         Catch ex As Exception
-            ComboBoxTransxitionXMLs.SelectedIndex = ComboBoxTransxitionXMLs.FindString("Configuration.xml")
+            ComboBoxTranxitionXMLs.SelectedIndex = ComboBoxTranxitionXMLs.FindString("Configuration.xml")
         End Try
 
         ' This is reached even after an error because the Catch handles every exception.

@@ -148,17 +148,17 @@ Partial Public Class UPCmain
             LabelCheckRunning.Visible = False
             ' The labels turn green here and the blink timer sets them back to blue on its first
             ' tick, which gives a short flash.
-            TimerMontorblink.Start()
+            TimerMonitorBlink.Start()
             Monitorrunning()
         Else
             LabelCheckRunning.Text = "Log checking paused"
             LabelCheckRunning.Visible = True
         End If
     End Sub
-    Private Sub TimerMontorblink_Tick(sender As Object, e As EventArgs) Handles TimerMontorblink.Tick
+    Private Sub TimerMonitorBlink_Tick(sender As Object, e As EventArgs) Handles TimerMonitorBlink.Tick
         LabelBackups.ForeColor = Color.Blue
         LabelRestores.ForeColor = Color.Blue
-        TimerMontorblink.Stop()
+        TimerMonitorBlink.Stop()
     End Sub
 
 #End Region

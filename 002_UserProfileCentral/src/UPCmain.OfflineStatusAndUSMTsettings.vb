@@ -6,7 +6,7 @@ Partial Public Class UPCmain
     Private Sub CheckOfflineMigrationStatus()
         Dim BackupsFiles As String()
         Dim RestoreFiles As String()
-        Dim computerName, MProgFullContents, TranxStoragePath, backupCurrentLine, restoreCurrentLine,
+        Dim computerName, MProgLastLine, TranxStoragePath, backupCurrentLine, restoreCurrentLine,
             EachLogFile, StoragePath, SuccessFile As String
 
         Try
@@ -29,7 +29,7 @@ Partial Public Class UPCmain
 
         BackupsFiles = System.IO.Directory.GetFiles(MigrationsLogFolder & "\backups")
 
-        MProgFullContents = ""
+        MProgLastLine = ""
         TranxStoragePath = ""
         Dim remoteImpersonator = New Impersonator(Domain & "\" & TextBoxUsername.Text, TextBoxPassword.Text)
 
@@ -65,12 +65,12 @@ Partial Public Class UPCmain
 
                         Dim reader As New IO.StreamReader(StoragePath & "\USMTcheck.log")
                         Do While reader.Peek <> -1
-                            MProgFullContents = reader.ReadLine() & vbCrLf
+                            MProgLastLine = reader.ReadLine() & vbCrLf
                         Loop
                         reader.Close()
 
-                        If InStr(1, MProgFullContents, "totalPercentageCompleted") = 0 Then
-                            If InStr(1, MProgFullContents, "errorCode, 0") <> 0 And InStr(1, MProgFullContents, "numberOfIgnoredErrors, 0") <> 0 Then
+                        If InStr(1, MProgLastLine, "totalPercentageCompleted") = 0 Then
+                            If InStr(1, MProgLastLine, "errorCode, 0") <> 0 And InStr(1, MProgLastLine, "numberOfIgnoredErrors, 0") <> 0 Then
                                 ListBoxBackupStatus.Items.Add(computerName.Trim & " - Backup, issued on " & TextParts(6) & " Completed")
                                 If My.Computer.FileSystem.FileExists(StoragePath & "\Progress.log") Then
                                     My.Computer.FileSystem.DeleteFile(StoragePath & "\Progress.log")
@@ -86,7 +86,7 @@ Partial Public Class UPCmain
                                     End If
                                 End If
 
-                            ElseIf InStr(1, MProgFullContents, "errorCode, 0") Then
+                            ElseIf InStr(1, MProgLastLine, "errorCode, 0") Then
                                 ListBoxBackupStatus.Items.Add(computerName.Trim & " - Backup " & TextParts(6) & " Completed with errors. Check Log!")
                                 If My.Computer.FileSystem.FileExists(StoragePath & "\Progress.log") Then
                                     My.Computer.FileSystem.DeleteFile(StoragePath & "\Progress.log")
@@ -155,12 +155,12 @@ Partial Public Class UPCmain
 
                         Dim reader As New IO.StreamReader(StoragePath & "\USMTcheck.log")
                         Do While reader.Peek <> -1
-                            MProgFullContents = reader.ReadLine() & vbCrLf
+                            MProgLastLine = reader.ReadLine() & vbCrLf
                         Loop
                         reader.Close()
 
-                        If InStr(1, MProgFullContents, "totalPercentageCompleted") = 0 Then
-                            If InStr(1, MProgFullContents, "errorCode, 0") <> 0 And InStr(1, MProgFullContents, "numberOfIgnoredErrors, 0") <> 0 Then
+                        If InStr(1, MProgLastLine, "totalPercentageCompleted") = 0 Then
+                            If InStr(1, MProgLastLine, "errorCode, 0") <> 0 And InStr(1, MProgLastLine, "numberOfIgnoredErrors, 0") <> 0 Then
                                 ListBoxRestoreStatus.Items.Add(computerName.Trim & " - Restore, issued on " & TextParts(6) & " Completed")
                                 If My.Computer.FileSystem.FileExists(StoragePath & "\Progress.log") Then
                                     My.Computer.FileSystem.DeleteFile(StoragePath & "\Progress.log")
@@ -178,7 +178,7 @@ Partial Public Class UPCmain
 
                                 End If
 
-                            ElseIf InStr(1, MProgFullContents, "errorCode, 0") Then
+                            ElseIf InStr(1, MProgLastLine, "errorCode, 0") Then
                                 ListBoxRestoreStatus.Items.Add(computerName.Trim & " - Restore " & TextParts(6) & " Completed with errors. Check Log!")
                                 If My.Computer.FileSystem.FileExists(StoragePath & "\Progress.log") Then
                                     My.Computer.FileSystem.DeleteFile(StoragePath & "\Progress.log")

@@ -17,7 +17,7 @@ Partial Public Class UPCmain
         Try
             '''''''''''''''' List USMT Config files 
             Dim ExcludeFrResult As Boolean = False
-            Dim CheckedXMLitems As String = "0"
+            Dim SettingValue As String = "0"
             Dim xmlsdir As System.IO.DirectoryInfo
             ' The trailing backslash is trimmed first so the separator is not doubled, e.g.
             ' "D:\Tools\" and "D:\Tools" both give "D:\Tools\USMT_x64_v10\". Only the x64 folder
@@ -40,14 +40,14 @@ Partial Public Class UPCmain
 
             End If
 
-            CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
+            SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
             ' A missing value, or one that names no .xml file, falls back to MigApp and MigUser.
-            If CheckedXMLitems Is Nothing OrElse Not CheckedXMLitems.ToUpper().Contains(".XML") Then CheckedXMLitems = "MIGAPP.XML MIGUSER.XML "
+            If SettingValue Is Nothing OrElse Not SettingValue.ToUpper().Contains(".XML") Then SettingValue = "MIGAPP.XML MIGUSER.XML "
             ' Matching is a case-insensitive substring search in the space-separated stored
             ' string. An item is checked if its file name appears anywhere in it, e.g. "MIGAPP.XML
             ' MIGUSER.XML " checks MigApp.xml and MigUser.xml and unchecks the rest.
             For i As Integer = 0 To Me.CheckedListBoxXML.Items.Count - 1
-                If CheckedXMLitems.ToUpper _
+                If SettingValue.ToUpper _
                     .IndexOf(CheckedListBoxXML.Items(i).ToString.ToUpper) <> -1 Then
                     CheckedListBoxXML.SetItemChecked(i, True)
 
@@ -55,7 +55,7 @@ Partial Public Class UPCmain
                     CheckedListBoxXML.SetItemChecked(i, False)
 
                 End If
-                If CheckedXMLitems.ToUpper _
+                If SettingValue.ToUpper _
                    .IndexOf(CheckedListBoxXMLdefault.Items(i).ToString.ToUpper) <> -1 Then
                     CheckedListBoxXMLdefault.SetItemChecked(i, True)
 
@@ -66,41 +66,41 @@ Partial Public Class UPCmain
             Next
 
 
-            CheckedXMLitems = "0"
-            CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxContinueOnErrors", Nothing)
+            SettingValue = "0"
+            SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxContinueOnErrors", Nothing)
             ' Flags are stored as "1". Any other value, including a missing one, leaves the box
             ' unchecked.
-            If CheckedXMLitems = "1" Then
+            If SettingValue = "1" Then
                 CheckBoxContinueOnErrors.Checked = True
             Else
                 CheckBoxContinueOnErrors.Checked = False
             End If
 
-            CheckedXMLitems = "0"
-            CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxIgnoreNetworkDrives", Nothing)
-            If CheckedXMLitems = "1" Then
+            SettingValue = "0"
+            SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxIgnoreNetworkDrives", Nothing)
+            If SettingValue = "1" Then
                 CheckBoxIgnoreNetworkDrives.Checked = True
             Else
                 CheckBoxIgnoreNetworkDrives.Checked = False
             End If
-            CheckedXMLitems = "0"
-            CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxFullVHD", Nothing)
-            If CheckedXMLitems = "1" Then
+            SettingValue = "0"
+            SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxFullVHD", Nothing)
+            If SettingValue = "1" Then
                 CheckBoxFullVHDdefault.Checked = True
             Else
                 CheckBoxFullVHDdefault.Checked = False
             End If
 
-            CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", Nothing)
-            If CheckedXMLitems = "1" Then
+            SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxEncrypt", Nothing)
+            If SettingValue = "1" Then
                 CheckBoxEncrypt.Checked = True
                 ' The password is only loaded when the encrypt flag is "1". It is stored
                 ' protected; a value saved before that is taken as it stands.
-                CheckedXMLitems = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "Encryptpassword", Nothing)
+                SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "Encryptpassword", Nothing)
                 Try
-                    TextBoxEncryptPassword.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(CheckedXMLitems), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+                    TextBoxEncryptPassword.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(SettingValue), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
                 Catch ex As Exception
-                    TextBoxEncryptPassword.Text = CheckedXMLitems
+                    TextBoxEncryptPassword.Text = SettingValue
                 End Try
             Else
                 CheckBoxEncrypt.Checked = False
@@ -188,7 +188,7 @@ Partial Public Class UPCmain
     Private Sub TextBoxCU_TextChanged(sender As Object, e As EventArgs) Handles TextBoxCU.TextChanged
         ' InStr returns 0 or a position, so the bitwise Or is non-zero exactly when at least one
         ' listed character is present.
-        If InStr(1, TextBoxCU.Text, dp) Or InStr(1, TextBoxCU.Text, "/") Or InStr(1, TextBoxCU.Text, "\") Or InStr(1, TextBoxCU.Text, "[") Or InStr(1, TextBoxCU.Text, "]") Or InStr(1, TextBoxCU.Text, ":") Or InStr(1, TextBoxCU.Text, ";") Or InStr(1, TextBoxCU.Text, "|") Or InStr(1, TextBoxCU.Text, "=") Or InStr(1, TextBoxCU.Text, ",") Or InStr(1, TextBoxCU.Text, "+") Or InStr(1, TextBoxCU.Text, "*") Or InStr(1, TextBoxCU.Text, "?") Or InStr(1, TextBoxCU.Text, "<") Or InStr(1, TextBoxCU.Text, ">") Then
+        If InStr(1, TextBoxCU.Text, Quote) Or InStr(1, TextBoxCU.Text, "/") Or InStr(1, TextBoxCU.Text, "\") Or InStr(1, TextBoxCU.Text, "[") Or InStr(1, TextBoxCU.Text, "]") Or InStr(1, TextBoxCU.Text, ":") Or InStr(1, TextBoxCU.Text, ";") Or InStr(1, TextBoxCU.Text, "|") Or InStr(1, TextBoxCU.Text, "=") Or InStr(1, TextBoxCU.Text, ",") Or InStr(1, TextBoxCU.Text, "+") Or InStr(1, TextBoxCU.Text, "*") Or InStr(1, TextBoxCU.Text, "?") Or InStr(1, TextBoxCU.Text, "<") Or InStr(1, TextBoxCU.Text, ">") Then
             MsgBox("Not allowed character")
             ' Assigning Text raises TextChanged again, so the check repeats and trims one
             ' character from the end each time until no listed character remains. A pasted bad
@@ -366,14 +366,14 @@ Partial Public Class UPCmain
                 GroupMigrationXML.Visible = True
             End If
             ButtonSelectedUserDefaults.Visible = True
-            Dim CheckedXMLitems As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedUserSettings", Nothing)
-            If Not CheckedXMLitems = Nothing Then
+            Dim CheckedUserItems As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedUserSettings", Nothing)
+            If Not CheckedUserItems = Nothing Then
                 ' Saved user options are only applied if they include "/ALLUSERS". Matching is a
                 ' case-insensitive substring search, and items are only ever checked here, never
                 ' unchecked.
-                If CheckedXMLitems.ToUpper.Contains("/ALLUSERS") Then
+                If CheckedUserItems.ToUpper.Contains("/ALLUSERS") Then
                     For users As Integer = 0 To Me.CheckedListBoxUsers.Items.Count - 1
-                        If CheckedXMLitems.ToUpper _
+                        If CheckedUserItems.ToUpper _
                         .IndexOf(CheckedListBoxUsers.Items(users).ToString.ToUpper) <> -1 Then
                             CheckedListBoxUsers.SetItemChecked(users, True)
 

@@ -8,8 +8,8 @@ Partial Public Class UPCmain
         Dim CopyDirFailedMsg As String = ""
         Dim DestFolder As String
         Dim SourceFolder As String
-        Dim net_Use_Snap2vhd As String
-        Dim Snap2vhd_run As String
+        Dim net_Use_Disk2vhd As String
+        Dim Disk2vhd_run As String
         ' Check user input
         If TextBoxUsername.Text = "" Or TextBoxPassword.Text = "" Then
             MsgBox("Please reenter 'Remote credentials'")
@@ -209,7 +209,7 @@ Partial Public Class UPCmain
             If TransToolStripMenuItem.Checked Then
                 ' Unlike the users list, this file is overwritten and holds a single line with the
                 ' selected XML name.
-                My.Computer.FileSystem.WriteAllText(TranXitionXMLStartupFile, ComboBoxTransxitionXMLs.SelectedItem & vbNewLine, False, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(TranXitionXMLStartupFile, ComboBoxTranxitionXMLs.SelectedItem & vbNewLine, False, System.Text.Encoding.Default)
             End If
         Catch ex As Exception
             MsgBox("Error occurred creating the file '" & UsersListFile & "' Error: " & ex.Message)
@@ -227,8 +227,8 @@ Partial Public Class UPCmain
             DestPath = "\\" & ComboBoxPCs.Text.TrimEnd("\"c) & "\c$\programdata\UPCentral\USMT_v10\"
             ' Both VHD lines are always built, but they are written into the script only when the
             ' VHD checkbox is ticked.
-            net_Use_Snap2vhd = "Net use T: " & dp & UPCstoreShare & dp
-            Snap2vhd_run = "disk2vhd64 -accepteula s: c: -h " & dp & "T:\" & UPCstoreBaseFolder & "UPC-" & ComboBoxPCs.Text.ToUpper & "\" & dateStr & "\C_VHDbackup.vhd" & dp
+            net_Use_Disk2vhd = "Net use T: " & Quote & UPCstoreShare & Quote
+            Disk2vhd_run = "disk2vhd64 -accepteula s: c: -h " & Quote & "T:\" & UPCstoreBaseFolder & "UPC-" & ComboBoxPCs.Text.ToUpper & "\" & dateStr & "\C_VHDbackup.vhd" & Quote
             Try
                 ' CopyDirFailedMsg is set before each step, so the shared Catch names the step
                 ' that failed.
@@ -245,20 +245,20 @@ Partial Public Class UPCmain
                 ' The old script is deleted first because every line below is appended, and a
                 ' leftover script would otherwise run its commands twice.
                 If My.Computer.FileSystem.FileExists(DestPath & "USMTRun.cmd") Then My.Computer.FileSystem.DeleteFile(DestPath & "USMTRun.cmd")
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\ & cd " & dp & "programdata\UPCentral\USMT_v10\" & dp & vbNewLine, True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\ & cd " & Quote & "programdata\UPCentral\USMT_v10\" & Quote & vbNewLine, True, System.Text.Encoding.Default)
                 ' "start /min" opens USMT in its own window and does not wait for it, so the lines
                 ' below, including the VHD image, run alongside it rather than after it finishes.
                 My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "start /min " & USMTcommandline & vbNewLine, True, System.Text.Encoding.Default)
                 If CheckBoxVHDbackup.Checked Then
-                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", net_Use_Snap2vhd & vbNewLine, True, System.Text.Encoding.Default)
+                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", net_Use_Disk2vhd & vbNewLine, True, System.Text.Encoding.Default)
                     ' This moves up from USMT_v10 to UPCentral, the folder where disk2vhd64.exe is
                     ' copied further down, so the bare command name on the next line resolves.
                     My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd.." & vbNewLine, True, System.Text.Encoding.Default)
-                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", Snap2vhd_run & vbNewLine, True, System.Text.Encoding.Default)
+                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", Disk2vhd_run & vbNewLine, True, System.Text.Encoding.Default)
                     ' VHDended.log is written only after disk2vhd64 returns, so its presence in
                     ' the store marks the end of the image step. No newline follows because it is
                     ' the last line of the script.
-                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "echo ended > " & dp & VHDfinished & dp, True, System.Text.Encoding.Default)
+                    My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "echo ended > " & Quote & VHDfinished & Quote, True, System.Text.Encoding.Default)
                 End If
             Catch ex As Exception
                 MsgBox(CopyDirFailedMsg & ex.Message)
@@ -315,12 +315,12 @@ Partial Public Class UPCmain
                 DestPath = "\\" & ComboBoxPCs.Text.TrimEnd("\"c) & "\c$\programdata\UPCentral\"
                 Dim temppath As String = TextBoxUPCStoreFolder.Text.TrimEnd("\"c) & "\UPC-" & ComboBoxPCs.Text.ToUpper & "\" & dateStr & "\"
                 If My.Computer.FileSystem.FileExists(DestPath & "USMTRun.cmd") Then My.Computer.FileSystem.DeleteFile(DestPath & "USMTRun.cmd")
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\ & cd " & dp & "programdata\UPCentral\" & dp & vbNewLine, True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\ & cd " & Quote & "programdata\UPCentral\" & Quote & vbNewLine, True, System.Text.Encoding.Default)
                 My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", TranXitionCommandline & vbNewLine, True, System.Text.Encoding.Default)
                 ' "IF ERRORLEVEL 1" is true for any exit code of 1 or higher. Either branch leaves
                 ' Error.log or Success.log in the store's date folder, which the PC reaches by its
                 ' UNC path.
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "IF ERRORLEVEL 1 (@echo %errorlevel% > " & dp & temppath & "Error.log" & dp & ") else (echo Migration Succeeded > " & dp & temppath & "Success.log" & dp & ")", True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "IF ERRORLEVEL 1 (@echo %errorlevel% > " & Quote & temppath & "Error.log" & Quote & ") else (echo Migration Succeeded > " & Quote & temppath & "Success.log" & Quote & ")", True, System.Text.Encoding.Default)
             Catch ex As Exception
                 MsgBox(CopyDirFailedMsg & ex.Message)
                 ButtonListUsers.Enabled = True

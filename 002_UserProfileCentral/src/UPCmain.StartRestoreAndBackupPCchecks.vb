@@ -17,7 +17,7 @@ Partial Public Class UPCmain
 
     Private Sub ButtonStartRestore_Click(sender As Object, e As EventArgs) Handles ButtonStartRestore.Click
 
-        Dim StrObjValue As String = ""
+        Dim CopyDirFailedMsg As String = ""
 
         If TextBoxUsername.Text = "" Or TextBoxPassword.Text = "" Then
             MsgBox("Please reenter 'Remote credentials'")
@@ -48,7 +48,7 @@ Partial Public Class UPCmain
 
         Dim UPCStore As String = TextBoxUPCStoreFolder.Text.TrimEnd("\") & "\" & "UPC-" & ComboBoxBackedUpPCs.Text & "\" & ComboBoxBackupSet.Text
 
-        Dim LocalFolder, UsersPath, RemoteUser As String
+        Dim RestoredFolder, UsersPath, RemoteUser As String
         ' The Impersonator is always built, but only credential options 2 and 3 begin
         ' impersonation. Every EndImpersonation uses the same condition, so begin and end stay
         ' paired.
@@ -112,39 +112,39 @@ Partial Public Class UPCmain
         End If
 
         'Create the Restore folder in the Backup Store
-        LocalFolder = TextBoxUPCStoreFolder.Text.TrimEnd("\") & "\" & "UPC-" & ComboBoxPcToRestoreTo.Text & "\" & dateStr & "\" & "restored"
+        RestoredFolder = TextBoxUPCStoreFolder.Text.TrimEnd("\") & "\" & "UPC-" & ComboBoxPcToRestoreTo.Text & "\" & dateStr & "\" & "restored"
 
         Try
-            If My.Computer.FileSystem.DirectoryExists(LocalFolder) = False Then
-                My.Computer.FileSystem.CreateDirectory(LocalFolder)
+            If My.Computer.FileSystem.DirectoryExists(RestoredFolder) = False Then
+                My.Computer.FileSystem.CreateDirectory(RestoredFolder)
             End If
             ' Remove logs from an earlier run in this folder, so the monitor does not show old
             ' progress or an old Success/Error result for the new restore.
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\USMTcheck.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\USMTcheck.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\USMTcheck.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\USMTcheck.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\USMTload.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\USMTload.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\USMTload.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\USMTload.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\USMTprog.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\USMTprog.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\USMTprog.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\USMTprog.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\Progress.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\Progress.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\Progress.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\Progress.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\Success.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\Success.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\Success.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\Success.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\Error.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\Error.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\Error.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\Error.log")
             End If
-            If My.Computer.FileSystem.FileExists(LocalFolder & "\Tranxition.log") = True Then
-                My.Computer.FileSystem.DeleteFile(LocalFolder & "\Tranxition.log")
+            If My.Computer.FileSystem.FileExists(RestoredFolder & "\Tranxition.log") = True Then
+                My.Computer.FileSystem.DeleteFile(RestoredFolder & "\Tranxition.log")
             End If
 
         Catch ex As Exception
             ' Errors from creating the folder and from deleting the old logs both land here.
-            MsgBox("The user '" & TextBoxUsername.Text & "' could not create the folder '" & LocalFolder)
+            MsgBox("The user '" & TextBoxUsername.Text & "' could not create the folder '" & RestoredFolder)
             If RadioRemoteCred2.Checked = True Or RadioRemoteCred3.Checked = True Then
                 RemoteCred.EndImpersonation()
             End If
@@ -267,7 +267,7 @@ Partial Public Class UPCmain
                 End If
                 ' The script first changes to the root, then to the USMT folder, and then starts
                 ' the built command line minimized.
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\" & " & " & "cd " & dp & "programdata\UPCentral\USMT_v10\" & dp & vbCrLf, True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\" & " & " & "cd " & Quote & "programdata\UPCentral\USMT_v10\" & Quote & vbCrLf, True, System.Text.Encoding.Default)
                 My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "start /min " & USMTcommandline, True, System.Text.Encoding.Default)
             Catch ex As Exception
                 MsgBox("Error occurred copying the folder " & " '" & SourcePath & "' to '" & DestPath & "' Error: " & ex.Message)
@@ -285,26 +285,26 @@ Partial Public Class UPCmain
             SourcePath = TextBoxUPCStoreFolder.Text.TrimEnd("\") & "\" & "MigrationManager" & "\"
             DestPath = "\\" & ComboBoxPcToRestoreTo.Text.TrimEnd("\") & "\c$\programdata\UPCentral\MigrationManager\"
             Try
-                ' StrObjValue is set before each step, so the catch message names the step that
+                ' CopyDirFailedMsg is set before each step, so the catch message names the step that
                 ' failed.
-                StrObjValue = "Error occurred copying the folder " & "'" & SourcePath & "' to '" & DestPath & "' Error: "
+                CopyDirFailedMsg = "Error occurred copying the folder " & "'" & SourcePath & "' to '" & DestPath & "' Error: "
                 'Copy the Tranxition MigrationManager from the UPC Store
                 My.Computer.FileSystem.CopyDirectory(SourcePath, DestPath, True)
                 'Create the USMTRun.cmd on the remote PC (c:\programdata\upcentral)
                 DestPath = "\\" & ComboBoxPcToRestoreTo.Text.TrimEnd("\") & "\c$\programdata\UPCentral\"
-                StrObjValue = "Error occurred creating " & " '" & DestPath & "USMTRun.cmd" & "' Error: "
+                CopyDirFailedMsg = "Error occurred creating " & " '" & DestPath & "USMTRun.cmd" & "' Error: "
                 ' As for USMT, delete the old script because the writes below append to it.
                 If My.Computer.FileSystem.FileExists(DestPath & "USMTRun.cmd") = True Then
                     My.Computer.FileSystem.DeleteFile(DestPath & "USMTRun.cmd")
                 End If
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\" & " & " & "cd " & dp & "programdata\UPCentral\" & dp & vbCrLf, True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "cd\" & " & " & "cd " & Quote & "programdata\UPCentral\" & Quote & vbCrLf, True, System.Text.Encoding.Default)
                 My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", TranXitionCommandline & vbCrLf, True, System.Text.Encoding.Default)
                 ' ERRORLEVEL 1 is true for any exit code of 1 or more. The result file goes to
-                ' LocalFolder in the store, which is why old Success.log and Error.log files are
+                ' RestoredFolder in the store, which is why old Success.log and Error.log files are
                 ' deleted above.
-                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "IF ERRORLEVEL 1 (@echo %errorlevel% > " & dp & LocalFolder & "\Error.log" & dp & ") else (echo Migration Succeeded > " & dp & LocalFolder & "\Success.log" & dp & ")", True, System.Text.Encoding.Default)
+                My.Computer.FileSystem.WriteAllText(DestPath & "USMTRun.cmd", "IF ERRORLEVEL 1 (@echo %errorlevel% > " & Quote & RestoredFolder & "\Error.log" & Quote & ") else (echo Migration Succeeded > " & Quote & RestoredFolder & "\Success.log" & Quote & ")", True, System.Text.Encoding.Default)
             Catch ex As Exception
-                MsgBox(StrObjValue & ex.Message)
+                MsgBox(CopyDirFailedMsg & ex.Message)
                 ButtonListUsers.Enabled = True
                 ButtonStartBackup.Enabled = True
                 GroupBoxPCtoRestoreTo.Enabled = True
@@ -380,9 +380,9 @@ Partial Public Class UPCmain
                 ' psexec -h runs the launcher with an elevated token, and -e skips loading the
                 ' account's profile. The store folder is passed to the launcher as its quoted
                 ' argument.
-                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
+                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & Quote & Domain & "\" & TextBoxUsername.Text & Quote & " -p " & Quote & TextBoxPassword.Text & Quote & " c:\programdata\UPCentral\USMT_v10\UPCrunUSMT.exe " & Quote & TextBoxUPCStoreFolder.Text.TrimEnd("\") & Quote
             Else
-                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCrunUSMT.exe " & dp & TextBoxUPCStoreFolder.Text.TrimEnd("\") & dp
+                RestoreProcessStartInfo.Arguments = " \\" & ComboBoxPcToRestoreTo.Text & " -h -e -u " & Quote & Domain & "\" & TextBoxUsername.Text & Quote & " -p " & Quote & TextBoxPassword.Text & Quote & " c:\programdata\UPCentral\UPCrunUSMT.exe " & Quote & TextBoxUPCStoreFolder.Text.TrimEnd("\") & Quote
             End If
             RestoreProcessStartInfo.WorkingDirectory = ""
             RestoreProcessStartInfo.WindowStyle = ProcessWindowStyle.Hidden

@@ -28,7 +28,7 @@ Partial Public Class UPCmain
     End Sub
 
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub UPCmain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
         TimerWaitCount = 0
         WaitOneMore = 0
@@ -57,7 +57,7 @@ Partial Public Class UPCmain
         Domain = Environment.UserDomainName
         RadioRemoteCred2.Text = "Other '" & Domain & "\' Domain local Admin"
 
-        dp = """" 'double quote
+        Quote = """" 'double quote
 
         ' PsExec shows a licence dialog on first use for each user; writing EulaAccepted up front
         ' stops that dialog from blocking remote runs.

@@ -160,7 +160,7 @@ Partial Public Class UPCmain
             ' copied through the c$ share in ListUsersToBackup, so both paths must change
             ' together. -h and -e are PsExec options: run elevated where possible, and do not load
             ' the account's profile.
-            proc.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & dp & Domain & "\" & TextBoxUsername.Text & dp & " -p " & dp & TextBoxPassword.Text & dp & " c:\programdata\UPCentral\UPCGetUsers.exe"
+            proc.Arguments = " \\" & ComboBoxPCs.Text & " -h -e -u " & Quote & Domain & "\" & TextBoxUsername.Text & Quote & " -p " & Quote & TextBoxPassword.Text & Quote & " c:\programdata\UPCentral\UPCGetUsers.exe"
             proc.WorkingDirectory = ""
             proc.WindowStyle = ProcessWindowStyle.Hidden
             Process.Start(proc)

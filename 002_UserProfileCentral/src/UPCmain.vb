@@ -17,7 +17,7 @@ Partial Public Class UPCmain
     ''' comparison with "" treat Nothing as empty, but member calls such as .Length or .Trim throw
     ''' until a value has been assigned.
     ''' </summary>
-    Dim dp As String
+    Dim Quote As String
     Dim checkedRadioRemoteCred As String
     Dim SourcePath As String
     Dim DestPath As String

@@ -31,13 +31,13 @@ Public Class TranxitionTests
         ' Extraction: the tool's XMLs, Configuration.xml first; the one chosen is remembered.
         Main.RadioButtonBackup.PerformClick()
         Main.ComboBoxPCs.Text = "PC5R1"
-        Assert.Equal({"Configuration.xml", "Custom.xml"}, Items(Main.ComboBoxTransxitionXMLs.Items))
-        Assert.Equal("Configuration.xml", Main.ComboBoxTransxitionXMLs.Text)
-        Main.ComboBoxTransxitionXMLs.SelectedIndex = 1
+        Assert.Equal({"Configuration.xml", "Custom.xml"}, Items(Main.ComboBoxTranxitionXMLs.Items))
+        Assert.Equal("Configuration.xml", Main.ComboBoxTranxitionXMLs.Text)
+        Main.ComboBoxTranxitionXMLs.SelectedIndex = 1
         Assert.Equal("Custom.xml", Registry.GetValue(Key, "XMLdefaultSelected", Nothing))
         Main.ComboBoxPCs.Text = ""
         Main.ComboBoxPCs.Text = "PC5R1"
-        Assert.Equal("Custom.xml", Main.ComboBoxTransxitionXMLs.Text)
+        Assert.Equal("Custom.xml", Main.ComboBoxTranxitionXMLs.Text)
         CheckUser(0)
         Assert.Equal("Start /WAIT " & ToolFolder & "MigrationManager.exe /AUTOEXTRACT /config " & ToolFolder & "Custom.xml /DATASTORE """ & StoreUnc & "\UPC-PC5R1\" & Today & """ /AllUsers ",
                      Main.TextBoxUSMTCommandLine.Text)
@@ -111,7 +111,7 @@ Public Class TranxitionTests
         Main.RadioButtonBackup.PerformClick()
         Main.ComboBoxPCs.Text = "PC5R1"
         Assert.StartsWith(StoreUnc & "\MigrationManager\Configuration.xml not found", Boxes.Texts.Last())
-        Assert.Empty(Main.ComboBoxTransxitionXMLs.Items)
+        Assert.Empty(Main.ComboBoxTranxitionXMLs.Items)
         ' Its configuration alone is not enough for an injection.
         Main.ComboBoxPCs.Text = ""
         Directory.CreateDirectory(Store & "/MigrationManager")
