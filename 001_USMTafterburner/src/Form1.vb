@@ -20,7 +20,7 @@ Public Class Form1
         ' line a second time.
         Timer1.Stop()
 
-        If Not osInfo.Version.Major = "10" Then
+        If Not osInfo.Version.Major = 10 Then
             MsgBox("OS version is not Windows 10" & vbCrLf & vbCrLf & "USMT afterburner only restores Sticky notes" & vbCrLf & "and 'Windows 10 Modern App' settings to Windows 10!" & vbCrLf & vbCrLf & "USMT afterburner will now close", MsgBoxStyle.Exclamation, "Wrong OS version ")
             Application.Exit()
             Exit Sub
@@ -34,7 +34,7 @@ Public Class Form1
                 Do While (myfile.Peek() <> -1)
                     ' ListBoxLines keeps the raw list lines, and the other handlers split them
                     ' again from here, so the two lists stay linked by item name.
-                    ListBoxLines.Items.Add(myfile.ReadLine().ToString())
+                    ListBoxLines.Items.Add(myfile.ReadLine())
                 Loop
                 myfile.Close()
 
@@ -48,7 +48,7 @@ Public Class Form1
                         Dim linestring As String() = ListBoxLines.Items.Item(i).Split(New Char() {";"c})
                         ' Sticky Notes backups sit under APPDATA, and every other backup sits
                         ' under LOCALAPPDATA.
-                        If linestring(0).Trim = "Legacy Sticky Notes" And osInfo.Version.Major = "10" Then
+                        If linestring(0).Trim = "Legacy Sticky Notes" And osInfo.Version.Major = 10 Then
                             If My.Computer.FileSystem.FileExists(Environ("APPDATA") & linestring(3).Trim()) Then
 
                                 CheckedListBoxBackups.Items.Add(linestring(0))

@@ -7,10 +7,6 @@ Imports System.Text
 Partial Public Class UPCmain
     Inherits System.Windows.Forms.Form
 
-#Region " Global variables "
-
-#End Region
-
 
     Private Sub BackgroundWorkerStartBackup_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerStartBackup.DoWork
         ' The work below reads and changes the form's controls and timers and shows messages, so

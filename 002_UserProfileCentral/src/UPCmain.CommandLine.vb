@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices
-Imports UPCconfig
 Imports System.Net.Mail
 Imports System.IO
 Imports Microsoft.Win32
@@ -74,7 +73,7 @@ Partial Public Class UPCmain
             ' When both OS-specific files are checked, each is kept only if it fits the running
             ' Windows version and was in the saved list; otherwise both end up unchecked.
             For I = 0 To CheckedListBoxXML.Items.Count - 1
-                If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN10.XML") <> -1 And WindowsVer.Contains("10.") = True And CheckedFiles.ToString.ToUpper.Contains("WIN10.XML") Then
+                If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN10.XML") <> -1 And WindowsVer.Contains("10.") = True And CheckedFiles.ToUpper.Contains("WIN10.XML") Then
                     CheckedListBoxXML.SetItemChecked(I, True)
                 Else
                     If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN10.XML") <> -1 Then
@@ -82,7 +81,7 @@ Partial Public Class UPCmain
                     End If
                 End If
 
-                If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN7AND8TOWIN10STICKYNOTES.XML") <> -1 And WindowsVer.Contains("10.") = False And CheckedFiles.ToString.ToUpper.Contains("WIN7AND8TOWIN10STICKYNOTES.XML") Then
+                If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN7AND8TOWIN10STICKYNOTES.XML") <> -1 And WindowsVer.Contains("10.") = False And CheckedFiles.ToUpper.Contains("WIN7AND8TOWIN10STICKYNOTES.XML") Then
                     CheckedListBoxXML.SetItemChecked(I, True)
                 Else
                     If CheckedListBoxXML.Items(I).ToString.ToUpper.IndexOf("WIN7AND8TOWIN10STICKYNOTES.XML") <> -1 Then
@@ -144,8 +143,7 @@ Partial Public Class UPCmain
     End Sub
     Public Sub setupGroupMigrationXML()
         'REG value for last selected Checked XML files MIGAPP.XML MIGUSER.XML EXCLUDESYSTEMFOLDERS.XML
-        Dim CheckedFiles As String = ""
-        CheckedFiles = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
+        Dim CheckedFiles As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
         ' This default lacks EXCLUDESYSTEMFOLDERS.XML, unlike the fallback in the selection
         ' handler.
         If CheckedFiles Is Nothing OrElse CheckedFiles.ToUpper.Contains(".XML") = False Then CheckedFiles = "MIGAPP.XML MIGUSER.XML "

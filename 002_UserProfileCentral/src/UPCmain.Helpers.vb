@@ -126,10 +126,9 @@ Partial Public Class UPCmain
         search.SearchScope = SearchScope.OneLevel
 
         Try
-            Dim test As SearchResult
             ' DirectoryEntry binds lazily. FindOne forces the bind, so bad credentials or an
             ' unreachable domain throw here rather than in the constructor.
-            test = search.FindOne
+            search.FindOne()
             Success = True
         Catch ex As Exception
             MsgBox(ex.Message)

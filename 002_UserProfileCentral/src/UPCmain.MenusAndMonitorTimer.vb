@@ -44,11 +44,9 @@ Partial Public Class UPCmain
         End If
     End Sub
 #End Region
-#Region ""
     Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs)
         ButtonListUsers.ForeColor = Color.Black
     End Sub
-#End Region
 #Region "Disable / enable  Gropubox"
     Private Sub EnableToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EnableToolStripMenuItem.Click
         GroupBoxRemoteCon.Enabled = True

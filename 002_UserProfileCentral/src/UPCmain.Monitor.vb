@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.IO.File
 Imports System.IO.FileStream
-Imports System.IO.FileSystem
 Imports System.IO.Compression
 
 Partial Public Class UPCmain

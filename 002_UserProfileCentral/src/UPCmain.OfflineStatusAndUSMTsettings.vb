@@ -23,8 +23,8 @@ Partial Public Class UPCmain
                 My.Computer.FileSystem.CreateDirectory(MigrationsLogFolder & "\restoredfrom")
             End If
         Catch ex As Exception
-            MsgBox("Error creating folders :" & Chr(13) & Chr(10) & MigrationsLogFolder & "\backups and" & Chr(13) & Chr(10) &
-                   MigrationsLogFolder & "\restores" & Chr(13) & Chr(10) & ex.Message)
+            MsgBox("Error creating folders :" & vbCrLf & MigrationsLogFolder & "\backups and" & vbCrLf &
+                   MigrationsLogFolder & "\restores" & vbCrLf & ex.Message)
         End Try
 
         BackupsFiles = System.IO.Directory.GetFiles(MigrationsLogFolder & "\backups")
@@ -39,13 +39,13 @@ Partial Public Class UPCmain
 
         Try
             For Each FILE In BackupsFiles
-                Dim FileParts2() As String = {IO.Path.GetFileNameWithoutExtension(FILE)}
+                computerName = IO.Path.GetFileNameWithoutExtension(FILE)
                 EachLogFile = IO.File.ReadAllText(FILE)
                 Dim TextParts() As String = EachLogFile.Split(Convert.ToChar("\"))
 
                 If EachLogFile.Contains(dateStr) Then
-                    If Not ListBoxBackups.Items.Contains(FileParts2(0) & " ") Then
-                        ListBoxBackups.Items.Add(FileParts2(0) & " ")
+                    If Not ListBoxBackups.Items.Contains(computerName & " ") Then
+                        ListBoxBackups.Items.Add(computerName & " ")
                         If GroupBoxMonitor.Enabled = False Then
                             GroupBoxMonitor.Enabled = True
                         End If
@@ -53,8 +53,6 @@ Partial Public Class UPCmain
                 Else
                     ' gather information to be checked
                     StoragePath = EachLogFile.Trim
-                    computerName = FileParts2(0)
-
                     If My.Computer.FileSystem.FileExists(StoragePath & "\USMTprog.log") Then
                         If My.Computer.FileSystem.FileExists(StoragePath & "\USMTcheck.log") Then
                             My.Computer.FileSystem.DeleteFile(StoragePath & "\USMTcheck.log")
@@ -127,13 +125,13 @@ Partial Public Class UPCmain
             RestoreFiles = System.IO.Directory.GetFiles(MigrationsLogFolder & "\restores")
 
             For Each FILE In RestoreFiles
-                Dim FileParts2() As String = {IO.Path.GetFileNameWithoutExtension(FILE)}
+                computerName = IO.Path.GetFileNameWithoutExtension(FILE)
                 EachLogFile = IO.File.ReadAllText(FILE)
                 Dim TextParts() As String = EachLogFile.Split(Convert.ToChar("\"))
 
                 If EachLogFile.Contains(dateStr) Then
-                    If Not ListBoxRestores.Items.Contains(FileParts2(0) & " ") Then
-                        ListBoxRestores.Items.Add(FileParts2(0) & " ")
+                    If Not ListBoxRestores.Items.Contains(computerName & " ") Then
+                        ListBoxRestores.Items.Add(computerName & " ")
                         If GroupBoxMonitor.Enabled = False Then
                             GroupBoxMonitor.Enabled = True
                         End If
@@ -143,8 +141,6 @@ Partial Public Class UPCmain
                     StoragePath = EachLogFile.Trim & "\restored"
 
                     ' from restores
-                    computerName = FileParts2(0)
-
                     If My.Computer.FileSystem.FileExists(StoragePath & "\USMTprog.log") Then
                         If My.Computer.FileSystem.FileExists(StoragePath & "\USMTcheck.log") Then
                             My.Computer.FileSystem.DeleteFile(StoragePath & "\USMTcheck.log")
@@ -267,7 +263,7 @@ Partial Public Class UPCmain
 
         Else
             Try
-                RestoredfromFolder = TextBoxUPCStoreFolder.Text.TrimEnd(Chr(92)) & "\UPC-" & PCname.ToUpper & "\" & dateStr & "\" & PCname.ToUpper & "_Ext"
+                RestoredfromFolder = TextBoxUPCStoreFolder.Text.TrimEnd("\"c) & "\UPC-" & PCname.ToUpper & "\" & dateStr & "\" & PCname.ToUpper & "_Ext"
 
                 ' get the latest in the list for that specific user
                 Dim di As New IO.DirectoryInfo(RestoredfromFolder)
@@ -366,11 +362,11 @@ Partial Public Class UPCmain
 
     Private Sub CheckBoxCustom_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxCustom.CheckedChanged
         If CheckBoxCustom.Checked Then
-            If Not (My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x64_v10\Custom.xml") And
-                My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x86_v10\Custom.xml")) Then
-                MsgBox("To use a 'Custom.xml' file, please place it at the 'UPC Tools USMT folder' locations:" & Chr(13) & Chr(10) &
-                       TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x64_v10\" & Chr(13) & Chr(10) &
-                       TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x86_v10\")
+            If Not (My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\Custom.xml") And
+                My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x86_v10\Custom.xml")) Then
+                MsgBox("To use a 'Custom.xml' file, please place it at the 'UPC Tools USMT folder' locations:" & vbCrLf &
+                       TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\" & vbCrLf &
+                       TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x86_v10\")
                 CheckBoxCustom.Checked = False
             End If
         End If
@@ -380,11 +376,11 @@ Partial Public Class UPCmain
 
     Private Sub CheckBoxConfig_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxConfig.CheckedChanged
         If CheckBoxConfig.Checked Then
-            If Not (My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x64_v10\Config.xml") And
-                My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x86_v10\Config.xml")) Then
-                MsgBox("To use a 'Config.xml' file, please place it at the 'UPC Tools USMT folder' locations:" & Chr(13) & Chr(10) &
-                       TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x64_v10\" & Chr(13) & Chr(10) &
-                       TextboxUPCToolsFolder.Text.TrimEnd(Chr(92)) & "\USMT_x86_v10\")
+            If Not (My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\Config.xml") And
+                My.Computer.FileSystem.FileExists(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x86_v10\Config.xml")) Then
+                MsgBox("To use a 'Config.xml' file, please place it at the 'UPC Tools USMT folder' locations:" & vbCrLf &
+                       TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\" & vbCrLf &
+                       TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x86_v10\")
                 CheckBoxConfig.Checked = False
             End If
         End If

@@ -17,7 +17,7 @@ Partial Public Class UPCmain
         Try
             '''''''''''''''' List USMT Config files 
             Dim ExcludeFrResult As Boolean = False
-            Dim SettingValue As String = "0"
+            Dim SettingValue As String
             Dim xmlsdir As System.IO.DirectoryInfo
             ' The trailing backslash is trimmed first so the separator is not doubled, e.g.
             ' "D:\Tools\" and "D:\Tools" both give "D:\Tools\USMT_x64_v10\". Only the x64 folder
@@ -66,7 +66,6 @@ Partial Public Class UPCmain
             Next
 
 
-            SettingValue = "0"
             SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxContinueOnErrors", Nothing)
             ' Flags are stored as "1". Any other value, including a missing one, leaves the box
             ' unchecked.
@@ -76,14 +75,12 @@ Partial Public Class UPCmain
                 CheckBoxContinueOnErrors.Checked = False
             End If
 
-            SettingValue = "0"
             SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxIgnoreNetworkDrives", Nothing)
             If SettingValue = "1" Then
                 CheckBoxIgnoreNetworkDrives.Checked = True
             Else
                 CheckBoxIgnoreNetworkDrives.Checked = False
             End If
-            SettingValue = "0"
             SettingValue = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckBoxFullVHD", Nothing)
             If SettingValue = "1" Then
                 CheckBoxFullVHDdefault.Checked = True

@@ -169,7 +169,7 @@ Partial Public Class UPCmain
                             RemoteUser = objValue.ToString
                         End If
                         If InStr(1, RemoteUser, "\") <> 0 Then
-                            RemoteUser = RemoteUser.ToString.Substring(InStr(RemoteUser, "\"))
+                            RemoteUser = RemoteUser.Substring(InStr(RemoteUser, "\"))
                         End If
                         ' A profile counts as existing only when its ntuser.dat is present.
                         If My.Computer.FileSystem.FileExists(UsersPath & RemoteUser.Trim & "\ntuser.dat") = True Then
@@ -453,11 +453,9 @@ Partial Public Class UPCmain
             If BackgroundWorkerRestore.IsBusy = True Then
                 BackgroundWorkerRestore.CancelAsync()
             End If
-            Dim PsexecProcess() As Process
             ' This kills every process named psexec on this machine, not only the one started for
             ' this restore. Other psexec sessions running at the same moment end too.
-            PsexecProcess = Process.GetProcessesByName("psexec")
-            For Each Proc As Process In PsexecProcess
+            For Each Proc As Process In Process.GetProcessesByName("psexec")
                 Proc.Kill()
             Next
             If TransToolStripMenuItem.Checked = True Then

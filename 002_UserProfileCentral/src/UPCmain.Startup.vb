@@ -264,7 +264,7 @@ Partial Public Class UPCmain
                             End If
                             ' UPCver is written only after every copy succeeds. Any exception
                             ' leaves the old version, so the update is offered again.
-                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "UPCver", CStr(UPCver))
+                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "UPCver", UPCver)
                             ' Updating resets the selected XML list to the defaults.
                             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", "MIGAPP.XML MIGUSER.XML WIN10.XML EXCLUDESYSTEMFOLDERS.XML")
                         Catch ex As Exception

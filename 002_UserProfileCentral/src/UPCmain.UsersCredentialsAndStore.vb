@@ -15,9 +15,7 @@ Partial Public Class UPCmain
     ''' button stays disabled while this runs, and every failure path enables it again.
     ''' </summary>
     Public Sub ListUsersToBackup()
-        Dim TestRead As Object
         Dim Impersonator As Impersonator
-        TestRead = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "CheckedXMLfiles", Nothing)
 
         ButtonListUsers.Enabled = False
         WindowsVer = ""
@@ -359,7 +357,6 @@ Partial Public Class UPCmain
     Private Sub TextBoxUsername_Leave(sender As Object, e As EventArgs) Handles TextBoxUsername.Leave
 
         TextBoxUsername.Text = TextBoxUsername.Text.Trim
-        TextBoxUsername.Text = TextBoxUsername.Text.Trim
         If TextBoxUsername.Text <> "" And RadioRemoteCred2.Checked Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "DomainLocalUsername", TextBoxUsername.Text)
         ElseIf TextBoxUsername.Text <> "" And RadioRemoteCred3.Checked Then
@@ -393,7 +390,6 @@ Partial Public Class UPCmain
             End If
         End If
 
-        TextBoxUsername.Text = TextBoxUsername.Text.Trim
         TextBoxUsername.Text = TextBoxUsername.Text.Trim
         If TextBoxUsername.Text <> "" And RadioRemoteCred2.Checked Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\UPcentral", "DomainLocalUsername", TextBoxUsername.Text)

@@ -105,7 +105,7 @@ Partial Public Class UPCmain
     ''' saved registry value.
     ''' </summary>
     Private Sub ReloadXMLfiles()
-        Dim XMLfilesDefault = "0"
+        Dim XMLfilesDefault As String
         'USMT environment on the computer running UPC
         Dim USMTEnvironment As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(TextboxUPCToolsFolder.Text.TrimEnd("\"c) & "\USMT_x64_v10\")
         ' Without the USMT folder the lists are left as they are.
